@@ -1,0 +1,11 @@
+namespace MailMgr
+{
+	public enum AppMessageType
+	{
+		Normal,
+
+		Re,
+
+		Fw
+	}
+}

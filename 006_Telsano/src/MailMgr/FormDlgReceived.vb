@@ -1,0 +1,34 @@
+Namespace MailMgr
+Public NotInheritable Class FormDlgReceived
+
+    ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+    Private Shared ReadOnly _formInstance As New FormDlgReceived
+
+    Public Shared ReadOnly Property Instance() As FormDlgReceived
+        Get
+            Return _formInstance
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Closing is always cancelled and the form only hidden, so the single shared instance is never
+    ''' disposed and can be shown again.
+    ''' </summary>
+    Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
+        e.Cancel = True
+        Me.Hide()
+    End Sub
+
+    Private Sub New()
+        '
+        ' Required for Windows Form Designer support
+        '
+        InitializeComponent()
+
+    End Sub
+
+    Private Sub buttonOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonOK.Click
+        Me.Close()
+    End Sub
+End Class
+End Namespace
