@@ -197,7 +197,7 @@ Public Class FormAddressBook
             Dim dr As DataRow
             ' Parses the Guid back from the hidden ID column.
             Dim uniqueKey As New Guid(Me.listViewAddress.SelectedItems(cnt).SubItems(0).Text)
-            dr = _dbExData.GetDataRow(uniqueKey)
+            dr = _dbExData.GetDataRow(New Object() {uniqueKey})
 
             Dim name As String = dr("adr_name").ToString
             Dim email As String = dr("adr_email").ToString

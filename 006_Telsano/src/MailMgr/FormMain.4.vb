@@ -446,7 +446,7 @@ Partial Public Class FormMain
                 AppCommon.SetupMdbDataFromSrcMessage(messageId, True, messageEncoding, AppSystemNodeId.Receive)
                 If _currentNodeId.Equals(AppSystemNodeId.Receive) Then
                     Dim drMd1 As DataRow
-                    drMd1 = AppCommon.DbExDataMd1.GetDataRow(messageId)
+                    drMd1 = AppCommon.DbExDataMd1.GetDataRow(New Object() {messageId})
                     Dim lvi As ListViewItem = getMessageListViewItem(drMd1)
                     insertMessageListViewItem(lvi)
                 End If

@@ -18,10 +18,6 @@ Namespace MailMgr
 		Inherits System.Windows.Forms.Form
 
 #Region "Code"
-		''' <summary>
-		''' Line break used to build the multi-line text of the update-check message boxes.
-		''' </summary>
-		Private Const CRLF As String = vbCrLf
 
 #End Region
 

@@ -97,11 +97,6 @@ Partial Public Class FormMain
 
 #Region "Pravite Var"
 
-	''' <summary>
-	''' SMTP and POP lines end with carriage return plus line feed. Chr of a constant argument is
-	''' allowed in a Const declaration.
-	''' </summary>
-	Private Const CRLF As String = Chr(13) & Chr(10)
 
     Private _listViewMessageSort As Telsano.ComponentExtension.AwListViewSort
 

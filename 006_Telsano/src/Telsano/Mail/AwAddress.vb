@@ -87,7 +87,7 @@ Public Class AwAddress
 			Dim sb As New StringBuilder()
 			For Each adr As String In _strAddr
 				If (0 < sb.Length) Then sb.Append(",")
-				sb.Append(AwMessageProcessing.ConvertToEncodedAddressFieldValue(adr, charsetEnc, encType))
+				sb.Append(AwMessageProcessing.ConvertToFoldedEncodedAddressFieldValue(adr, charsetEnc, encType))
 			Next
 			Return sb.ToString()
 		End Get

@@ -1,0 +1,17 @@
+Imports Telsano.Mail
+
+Namespace MailMgr.Tests
+
+    ''' <summary>Header and body parts decoded the way the receive path reads them.</summary>
+    Public Class MailPartTests
+
+        <Fact>
+        Public Sub EncodedWordsInAHeaderAreDecoded()
+            Dim field As String = "Subject: =?ISO-2022-JP?B?GyRCJUYlOSVIGyhC?= and =?utf-8?Q?caf=C3=A9?="
+            Assert.Equal("Subject", AwMessageProcessing.GetFieldName(field))
+            Assert.Equal("テスト and café", AwMessageProcessing.GetFieldValue(field))
+        End Sub
+
+    End Class
+
+End Namespace
