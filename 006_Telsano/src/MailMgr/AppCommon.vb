@@ -23,22 +23,22 @@ Public Class AppCommon
     'Variables (App.config)
     '-------------
     'File Path
-    Public Shared DataFileName As String
+    Public Shared DataFileName As String = Application.StartupPath & "\MailMgrData.mdb"
     ''' <summary>
     ''' Folder paths are stored without a trailing separator, and the path helpers append "\"
     ''' themselves.
     ''' </summary>
-    Public Shared AppSrcMessagePath As String
-    Public Shared AppCachePath As String
-    Public Shared AppWorkSpacePath As String
+    Public Shared AppSrcMessagePath As String = Application.StartupPath & "\SrcMessage"
+    Public Shared AppCachePath As String = Application.StartupPath & "\Cache"
+    Public Shared AppWorkSpacePath As String = Application.StartupPath & "\WorkSpace"
 
     'SystemLimit
-    Public Shared MinDate As DateTime
+    Public Shared MinDate As DateTime = New DateTime(100, 1, 1)
     ''' <summary>
     ''' MaxDate stands in for md1_date2 and md1_date3 when a message has no usable Received date.
     ''' </summary>
-    Public Shared MaxDate As DateTime
-    Public Shared CacheKeepDays As Integer
+    Public Shared MaxDate As DateTime = DateTime.MaxValue
+    Public Shared CacheKeepDays As Integer = 1
 
     '-------------
     'Variables (Dataview)
@@ -64,7 +64,7 @@ Public Class AppCommon
     '-------------
     'Variables (App.config: AccountSetting)
     '-------------
-    Public Shared CryptogramKey() As Byte
+    Public Shared CryptogramKey() As Byte = Encoding.ASCII.GetBytes("CHANGEME")
     'Tab1
     Public Shared FromName As String
     Public Shared FromAddress As String

@@ -1,0 +1,34 @@
+Imports System.Reflection
+Imports System.Runtime.Serialization
+
+Namespace MailMgr.Tests
+
+    ''' <summary>Reaches the program's own private steps the way FormMain runs them.</summary>
+    Public Module TestProgram
+
+        ''' <summary>A FormMain without a window, for its steps that use no control.</summary>
+        Public Function BareFormMain() As Global.MailMgr.FormMain
+            Dim f As Global.MailMgr.FormMain = CType(FormatterServices.GetUninitializedObject(GetType(Global.MailMgr.FormMain)), Global.MailMgr.FormMain)
+            GC.SuppressFinalize(f)
+            Return f
+        End Function
+
+        Public Function CallPrivate(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
+            Dim m As MethodInfo = target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            Try
+                Return m.Invoke(target, args)
+            Catch ex As TargetInvocationException
+                Throw ex.InnerException
+            End Try
+        End Function
+
+        ''' <summary>A new empty folder for one test's data file.</summary>
+        Public Function NewFolder() As String
+            Dim dir As String = Path.Combine(Path.GetTempPath(), "mailmgr-test-" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(dir)
+            Return dir
+        End Function
+
+    End Module
+
+End Namespace
