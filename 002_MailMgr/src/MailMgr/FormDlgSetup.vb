@@ -10,10 +10,23 @@ Namespace MailMgr
 ''' </summary>
 Public Class FormDlgSetup
 
+    ' Binding manager of AppCommon.DvSgn, shared by the signature name combo and body text.
+    Private _bmb As BindingManagerBase
+
     Public Sub New()
         ' Windows フォーム デザイナー サポートに必要です。
         InitializeComponent()
         ' InitializeComponent() 呼び出しを行ってください。
+    End Sub
+
+    Private Sub setupControlStateSignature()
+        ' The signature fields and Delete are usable only while at least one signature exists.
+        If 0 < AppCommon.DvSgn.Count Then
+            Me.panelSignature.Enabled = True
+        Else
+            Me.panelSignature.Enabled = False
+        End If
+        Me.buttonDelete.Enabled = Me.panelSignature.Enabled
     End Sub
 
     Private Sub setupControlStateLanguage()
@@ -123,6 +136,63 @@ Public Class FormDlgSetup
 
         Me.textPopPassword.Text = tempString
 
+        ' [Basic Settings] - [Connection Method]
+        Try
+            Me.radioConnectDialup.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "ConnectDialup", "False"))
+            Me.radioConnectLan.Checked = Not Me.radioConnectDialup.Checked
+        Catch
+        End Try
+
+        ' GetEntryNames returns Nothing when the phonebook cannot be read, and the list stays empty.
+        Dim entryNames() As String = New Telsano.Dialup.AwDialupLE().GetEntryNames()
+        If entryNames IsNot Nothing Then
+            Me.comboConnectEntry.Items.AddRange(entryNames)
+            ' A saved name that is no longer in the phonebook leaves the combo unselected.
+            Me.comboConnectEntry.SelectedIndex = _
+            Me.comboConnectEntry.Items.IndexOf(sampleIni.GetValue(Application.ProductName, "ConnectEntryName", ""))
+        End If
+
+        ' [Send] - [Authentication Method]
+        Try
+            ' All six checkboxes share one Try. A value that fails to parse skips the rest.
+            Me.checkPopBeforeSmtp.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "PopBeforSmtp", "False"))
+            Me.checkSmtpAuth.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuth", "False"))
+            Me.checkSmtpAuthCramMd5.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuthCramMd5", "False"))
+            Me.checkSmtpAuthLogin.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuthLogin", "False"))
+            Me.checkSmtpAuthPlain.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuthPlain", "False"))
+            Me.checkSmtpUser.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpUser", "False"))
+        Catch
+        End Try
+        Me.textSmtpUserId.Text = sampleIni.GetValue(Application.ProductName, "SmtpUserId", "")
+
+        ' The SMTP password is stored like the POP one, and any failure also leaves it empty.
+        tempString = ""
+        cryptogramString = sampleIni.GetValue(Application.ProductName, "SmtpPassword", "")
+        Try
+            encryptedCommonData = Convert.FromBase64String(cryptogramString)
+            decryptedCommonData = AwCryptogram.Decrypt(encryptedCommonData, AppCommon.CryptogramKey)
+            tempString = System.Text.Encoding.Unicode.GetString(decryptedCommonData)
+        Catch
+        End Try
+
+        Me.textSmtpPassword.Text = tempString
+
+        ' [Receive] - [Authentication Method]
+        Try
+            Me.checkApop.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "Apop", "False"))
+        Catch
+        End Try
+
+        ' [Receive] - [Automatic Receiving]
+        Try
+            ' One Try for the group. A bad value, or an interval outside 1..60, skips the rest.
+            Me.checkAutoReceive.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceive", "False"))
+            Me.numericAutoReceiveInterval.Value = Decimal.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceiveInterval", "10"))
+            Me.checkAutoReceiveDialog.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceiveDialog", "False"))
+            Me.checkAutoReceiveSound.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceiveSound", "False"))
+        Catch
+        End Try
+
         ' A value that does not parse leaves the checkbox in its designer state, unchecked.
         Try
             Me.checkLeaveMessage.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "LeaveMessage", "False"))
@@ -184,6 +254,28 @@ Public Class FormDlgSetup
         Catch
         End Try
 
+        ' [Mail Creation] - [Adjustment]
+        Try
+            ' A value that does not parse or is outside the designer range of 10 to 255 keeps 70.
+            Me.numericAdjustLen.Value = Integer.Parse(sampleIni.GetValue(Application.ProductName, "AdjustLen", AppCommon.ADJUST_DEFAULT_LEN.ToString()))
+        Catch
+        End Try
+
+        ' [Signature]
+        ' The combo lists the rows of AppCommon.DvSgn by name, and its text and the body text are
+        ' bound to the current row, so edits go straight into the table.
+        Me._bmb = Me.BindingContext(AppCommon.DvSgn)
+        Me.comboSignatureName.DataSource = AppCommon.DvSgn
+        Me.comboSignatureName.DisplayMember = "sgn_name"
+        Me.comboSignatureName.DataBindings.Add("Text", AppCommon.DvSgn, "sgn_name")
+        Me.textSignatureBody.DataBindings.Add("Text", AppCommon.DvSgn, "sgn_body")
+        Try
+            Me.comboSignatureName.SelectedIndex = _
+            Integer.Parse(sampleIni.GetValue(Application.ProductName, "SgnIndex", "0"))
+        Catch
+        End Try
+        Me.setupControlStateSignature()
+
         ' Editionごとのコントロール状態の設定(課金対象項目等の入力不可化)
         Me.setupControlStateForCurrentEdition()
     End Sub
@@ -217,6 +309,47 @@ Public Class FormDlgSetup
             cryptogramString = Convert.ToBase64String(encryptedCommonData)
 
             sampleIni.WriteValue(Application.ProductName, "PopPassword", cryptogramString)
+            ' [Basic Settings] - [Connection Method]
+            AppCommon.ConnectDialup = Me.radioConnectDialup.Checked
+            AppCommon.ConnectEntryName = Me.comboConnectEntry.Text
+            sampleIni.WriteValue(Application.ProductName, "ConnectDialup", AppCommon.ConnectDialup.ToString())
+            sampleIni.WriteValue(Application.ProductName, "ConnectEntryName", AppCommon.ConnectEntryName)
+
+            ' [Send] - [Authentication Method]
+            AppCommon.PopBeforSmtp = Me.checkPopBeforeSmtp.Checked
+            AppCommon.SmtpAuth = Me.checkSmtpAuth.Checked
+            AppCommon.SmtpAuthCramMd5 = Me.checkSmtpAuthCramMd5.Checked
+            AppCommon.SmtpAuthLogin = Me.checkSmtpAuthLogin.Checked
+            AppCommon.SmtpAuthPlain = Me.checkSmtpAuthPlain.Checked
+            AppCommon.SmtpUser = Me.checkSmtpUser.Checked
+            AppCommon.SmtpUserId = Me.textSmtpUserId.Text
+            AppCommon.SmtpPassword = Me.textSmtpPassword.Text
+            sampleIni.WriteValue(Application.ProductName, "PopBeforSmtp", AppCommon.PopBeforSmtp.ToString())
+            sampleIni.WriteValue(Application.ProductName, "SmtpAuth", AppCommon.SmtpAuth.ToString())
+            sampleIni.WriteValue(Application.ProductName, "SmtpAuthCramMd5", AppCommon.SmtpAuthCramMd5.ToString())
+            sampleIni.WriteValue(Application.ProductName, "SmtpAuthLogin", AppCommon.SmtpAuthLogin.ToString())
+            sampleIni.WriteValue(Application.ProductName, "SmtpAuthPlain", AppCommon.SmtpAuthPlain.ToString())
+            sampleIni.WriteValue(Application.ProductName, "SmtpUser", AppCommon.SmtpUser.ToString())
+            sampleIni.WriteValue(Application.ProductName, "SmtpUserId", AppCommon.SmtpUserId)
+
+            ' The SMTP password is encrypted and Base64 encoded like the POP one.
+            decryptedCommonData = Encoding.Unicode.GetBytes(AppCommon.SmtpPassword)
+            encryptedCommonData = AwCryptogram.Encrypt(decryptedCommonData, AppCommon.CryptogramKey)
+            cryptogramString = Convert.ToBase64String(encryptedCommonData)
+
+            sampleIni.WriteValue(Application.ProductName, "SmtpPassword", cryptogramString)
+            ' [Receive] - [Authentication Method]
+            AppCommon.Apop = Me.checkApop.Checked
+            sampleIni.WriteValue(Application.ProductName, "Apop", AppCommon.Apop.ToString())
+            ' [Receive] - [Automatic Receiving]
+            AppCommon.AutoReceive = Me.checkAutoReceive.Checked
+            AppCommon.AutoReceiveInterval = CInt(Me.numericAutoReceiveInterval.Value)
+            AppCommon.AutoReceiveDialog = Me.checkAutoReceiveDialog.Checked
+            AppCommon.AutoReceiveSound = Me.checkAutoReceiveSound.Checked
+            sampleIni.WriteValue(Application.ProductName, "AutoReceive", AppCommon.AutoReceive.ToString())
+            sampleIni.WriteValue(Application.ProductName, "AutoReceiveInterval", AppCommon.AutoReceiveInterval.ToString())
+            sampleIni.WriteValue(Application.ProductName, "AutoReceiveDialog", AppCommon.AutoReceiveDialog.ToString())
+            sampleIni.WriteValue(Application.ProductName, "AutoReceiveSound", AppCommon.AutoReceiveSound.ToString())
             ' [Receive] - [Others]
             AppCommon.LeaveMessage = Me.checkLeaveMessage.Checked
             sampleIni.WriteValue(Application.ProductName, "LeaveMessage", AppCommon.LeaveMessage.ToString())
@@ -240,6 +373,25 @@ Public Class FormDlgSetup
             AppCommon.SetupFieldEncoding()
             AppCommon.SetupParameterEncoding()
             AppCommon.SetupAttachmentEncoding()
+
+            ' [Mail Creation] - [Adjustment]
+            AppCommon.AdjustLen = CInt(Me.numericAdjustLen.Value)
+            sampleIni.WriteValue(Application.ProductName, "AdjustLen", AppCommon.AdjustLen.ToString())
+
+            ' [Signature]
+            ' With no signature selected the index is stored as 0.
+            AppCommon.SgnIndex = Me.comboSignatureName.SelectedIndex
+            If AppCommon.SgnIndex < 0 Then
+                AppCommon.SgnIndex = 0
+            End If
+            sampleIni.WriteValue(Application.ProductName, "SgnIndex", AppCommon.SgnIndex.ToString())
+            ' The pending edit of the current row is committed before the table is saved to the
+            ' data file.
+            Me._bmb.EndCurrentEdit()
+            AppCommon.DbExDataSgn.Update()
+        Else
+            ' Signatures added, deleted or edited in this dialog are dropped from the table.
+            AppCommon.DvSgn.Table.RejectChanges()
         End If
     End Sub
 
@@ -286,18 +438,41 @@ Public Class FormDlgSetup
         Me.comboFieldEncoding.SelectedIndex = 0
         Me.comboParameterEncoding.SelectedIndex = 0
         Me.comboAttachmentEncoding.SelectedIndex = 0
+        Me.numericAdjustLen.Value = AppCommon.ADJUST_DEFAULT_LEN
     End Sub
 
     Private Sub buttonAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonAdd.Click
+        ' At most 10 signatures. The new row is only added to the table here; it reaches the data
+        ' file when the dialog closes with OK.
+        If 10 <= AppCommon.DvSgn.Count Then
+            Exit Sub
+        End If
+        AppCommon.DbExDataSgn.AddNewRow(New String() {"sgn_id", "sgn_name", "sgn_body"}, _
+            New Object() {Guid.NewGuid(), "Signature", ""}, False)
+        Me._bmb.Position = AppCommon.DvSgn.Count - 1
+        Me.setupControlStateSignature()
+        Me.setupControlStateForCurrentEdition()
     End Sub
 
     Private Sub buttonDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonDelete.Click
+        ' The selected row is only marked deleted here; the data file changes when the dialog
+        ' closes with OK.
+        If AppCommon.DvSgn.Count = 0 Then
+            Exit Sub
+        End If
+        AppCommon.DbExDataSgn.DeleteRow(Me.comboSignatureName.SelectedIndex, False)
+        Me.setupControlStateSignature()
+        Me.setupControlStateForCurrentEdition()
     End Sub
 
     Private Sub comboSignatureName_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboSignatureName.Leave
+        ' Commits the edited name to the row, so the list shows it.
+        Me._bmb.EndCurrentEdit()
     End Sub
 
     Private Sub comboSignatureName_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboSignatureName.DropDown
+        ' Commits the edited name before the list opens.
+        Me._bmb.EndCurrentEdit()
     End Sub
 End Class
 End Namespace

@@ -603,7 +603,7 @@ Partial Public Class FormMain
                 If AppCommon.AutoReceiveDialog = True Then
                     FormDlgReceived.Instance.Show()
                 End If
-                If AppCommon.AutoReceiveDialog = True Then
+                If AppCommon.AutoReceiveSound = True Then
                     Beep()
                 End If
             End If
