@@ -49,7 +49,7 @@ Public Class AwFolderDialog
     ' IMalloc demacrates the OLE API for accessing the system heap.
     ' It is recommended by Microsoft to use the system heap whenever using a
     ' Windows API that does dynamic allocations with LPITEMIDLIST or LPSTR.
-    <Guid("00000002-0000-0000-C000-000000000046"), _
+    <ComImport(), Guid("00000002-0000-0000-C000-000000000046"), _
      InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> _
     Private Interface IMalloc
         <PreserveSig()> _
