@@ -1,0 +1,39 @@
+Imports System.Windows.Forms
+Imports Telsano.Setting
+Imports MailMgr
+
+Namespace MailMgr.Tests
+
+    ''' <summary>Starting and closing the main window.</summary>
+    Public Class StartTests
+
+        <Fact>
+        Public Sub FirstStartMakesTheDataFileAndClosingSavesTheLayout()
+            Dim folder As String
+            Using app As New AppSession()
+                folder = app.Folder
+                Assert.True(File.Exists(AppCommon.DataFileName.Replace("\", "/")))
+                Assert.True(Directory.Exists(AppCommon.AppCachePath.Replace("\", "/")))
+                Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
+                Assert.Equal(1, tree.Nodes.Count)
+                Assert.Equal(5, tree.Nodes(0).Nodes.Count)
+                Assert.NotEqual(Guid.Empty, AppSystemNodeId.Receive)
+                Assert.Empty(app.Messages)
+                tree.SelectedNode = tree.Nodes(0).Nodes(1)
+                AppSession.Pump(100)
+            End Using
+            Dim ini As New AwIni(AppSession.IniFile)
+            Assert.NotEqual("", ini.GetValue("FormMain", "TreeViewSelectedNode", ""))
+            Assert.NotEqual("", ini.GetValue("FormMain", "ListColWidth_7", ""))
+        End Sub
+
+        <Fact>
+        Public Sub StartWithoutAnAccountOffersTheSetup()
+            Using app As New AppSession(New Dictionary(Of String, String))
+                Assert.Contains("Required information", app.Messages(0))
+            End Using
+        End Sub
+
+    End Class
+
+End Namespace
