@@ -99,12 +99,16 @@ Namespace MailMgr.Tests
             Return result
         End Function
 
-        ''' <summary>A member of the window (WithEvents controls are properties).</summary>
         Public Function Field(Of T)(ByVal name As String) As T
-            Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-            Dim p As PropertyInfo = GetType(Global.MailMgr.FormMain).GetProperty(name, flags)
-            If p IsNot Nothing Then Return CType(p.GetValue(Form, Nothing), T)
-            Return CType(GetType(Global.MailMgr.FormMain).GetField(name, flags).GetValue(Form), T)
+            Return Member(Of T)(Form, name)
+        End Function
+
+        ''' <summary>The first open window of a type, such as the editor the program opened.</summary>
+        Public Shared Function OpenForm(Of T As Form)() As T
+            For Each f As Form In Application.OpenForms
+                If TypeOf f Is T Then Return CType(f, T)
+            Next
+            Return Nothing
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose

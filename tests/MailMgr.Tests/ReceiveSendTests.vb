@@ -50,6 +50,50 @@ Namespace MailMgr.Tests
             Assert.Equal(0, MailServers.Count())
         End Sub
 
+        ''' <summary>Writes a new message in the editor and saves it to Send.</summary>
+        Friend Shared Sub WriteToSend(ByVal app As AppSession, ByVal subject As String, ByVal body As String)
+            app.Run("menuMailNew_Click")
+            Dim editor As FormMailEdit = AppSession.OpenForm(Of FormMailEdit)()
+            Member(Of TextBox)(editor, "textTo").Text = MailServers.Address
+            Member(Of TextBox)(editor, "textSubject").Text = subject
+            Member(Of RichTextBox)(editor, "richDisplayText").Text = body
+            CallPrivate(editor, "menuMailSaveSend_Click", Nothing, EventArgs.Empty)
+            AppSession.Pump(200)
+        End Sub
+
+        ''' <summary>Waits until the mailbox holds the given number of messages.</summary>
+        Friend Shared Function WaitForMailbox(ByVal count As Integer) As Integer
+            Dim n As Integer
+            For i As Integer = 1 To 50
+                n = MailServers.Count()
+                If n = count Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Return n
+        End Function
+
+        <Fact>
+        Public Sub SentMessageMovesToSentAndArrives()
+            MailServers.Clear()
+            Using app As New AppSession()
+                WriteToSend(app, "Report", "The numbers are in.")
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Send).Items.Count)
+                app.Run("menuMailSend_Click")
+                Assert.Empty(app.Messages)
+                Assert.Equal(0, ShowFolder(app, AppSystemNodeId.Send).Items.Count)
+                Dim sent As ListView = ShowFolder(app, AppSystemNodeId.Sent)
+                Assert.Equal(1, sent.Items.Count)
+                Assert.Equal("Report", sent.Items(0).SubItems(1).Text)
+                Assert.Equal(1, WaitForMailbox(1))
+                ' The next receive brings it back.
+                Dim inbox As ListView = ShowFolder(app, AppSystemNodeId.Receive)
+                app.Run("menuMailReceive_Click")
+                Assert.Equal(1, inbox.Items.Count)
+                SelectMessage(inbox, 0)
+                Assert.Contains("The numbers are in.", app.Field(Of RichTextBox)("richDisplayText").Text)
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

@@ -22,6 +22,14 @@ Namespace MailMgr.Tests
             End Try
         End Function
 
+        ''' <summary>A member of a window (WithEvents controls are properties).</summary>
+        Public Function Member(Of T)(ByVal target As Object, ByVal name As String) As T
+            Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+            Dim p As PropertyInfo = target.GetType().GetProperty(name, flags)
+            If p IsNot Nothing Then Return CType(p.GetValue(target, Nothing), T)
+            Return CType(target.GetType().GetField(name, flags).GetValue(target), T)
+        End Function
+
         ''' <summary>A new empty folder for one test's data file.</summary>
         Public Function NewFolder() As String
             Dim dir As String = Path.Combine(Path.GetTempPath(), "mailmgr-test-" & Guid.NewGuid().ToString("N"))
