@@ -60,6 +60,15 @@ Namespace MailMgr.Tests
             Return d
         End Function
 
+        ''' <summary>The account with more settings, given as name and value pairs.</summary>
+        Public Shared Function Account(ByVal ParamArray pairs() As String) As Dictionary(Of String, String)
+            Dim d As Dictionary(Of String, String) = Account()
+            For i As Integer = 0 To pairs.Length - 1 Step 2
+                d(pairs(i)) = pairs(i + 1)
+            Next
+            Return d
+        End Function
+
         ''' <summary>A password as the setup dialog stores it.</summary>
         Public Shared Function Encrypted(ByVal password As String) As String
             Return Convert.ToBase64String(Telsano.Utility.AwCryptogram.Encrypt( _

@@ -63,6 +63,16 @@ Namespace MailMgr.Tests
             script("deliver.sh", message)
         End Sub
 
+        ''' <summary>How many lines of a server's log (postfix or dovecot) hold the text, after a moment for the server to write.</summary>
+        Public Function LogCount(ByVal server As String, ByVal text As String) As Integer
+            Threading.Thread.Sleep(300)
+            Dim n As Integer = 0
+            For Each line As String In File.ReadAllLines("/var/log/mailmgr-" & server & ".log")
+                If line.Contains(text) Then n += 1
+            Next
+            Return n
+        End Function
+
         ''' <summary>The number of messages in the mailbox, read over POP3.</summary>
         Public Function Count() As Integer
             Using client As New Net.Sockets.TcpClient("127.0.0.1", 110)

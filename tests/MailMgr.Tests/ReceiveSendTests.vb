@@ -94,6 +94,74 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
+        <Theory>
+        <InlineData("SmtpAuthPlain", "PLAIN")>
+        <InlineData("SmtpAuthLogin", "LOGIN")>
+        <InlineData("SmtpAuthCramMd5", "CRAM-MD5")>
+        Public Sub SendAuthenticatesWithTheChosenMechanism(ByVal key As String, ByVal method As String)
+            MailServers.Clear()
+            Dim before As Integer = MailServers.LogCount("postfix", "sasl_method=" & method & ", sasl_username=" & MailServers.User)
+            Using app As New AppSession(AppSession.Account("SmtpAuth", "True", key, "True"))
+                WriteToSend(app, "Auth " & method, "Signed in.")
+                app.Run("menuMailSend_Click")
+                Assert.Empty(app.Messages)
+            End Using
+            Assert.Equal(1, WaitForMailbox(1))
+            Assert.Equal(before + 1, MailServers.LogCount("postfix", "sasl_method=" & method & ", sasl_username=" & MailServers.User))
+        End Sub
+
+        <Fact>
+        Public Sub PopBeforeSmtpLogsInBeforeSending()
+            MailServers.Clear()
+            Dim before As Integer = MailServers.LogCount("dovecot", "Login: user=<" & MailServers.User & ">")
+            Using app As New AppSession(AppSession.Account("PopBeforSmtp", "True"))
+                WriteToSend(app, "After POP", "Sent after a POP login.")
+                app.Run("menuMailSend_Click")
+                Assert.Empty(app.Messages)
+            End Using
+            Assert.Equal(before + 1, MailServers.LogCount("dovecot", "Login: user=<" & MailServers.User & ">"))
+            Assert.Equal(1, WaitForMailbox(1))
+        End Sub
+
+        <Fact>
+        Public Sub ApopReceives()
+            MailServers.Clear()
+            MailServers.Deliver(Message("By APOP", "Digest login."))
+            Dim before As Integer = MailServers.LogCount("dovecot", "method=APOP")
+            Using app As New AppSession(AppSession.Account("Apop", "True"))
+                Dim list As ListView = ShowFolder(app, AppSystemNodeId.Receive)
+                app.Run("menuMailReceive_Click")
+                Assert.Equal(1, list.Items.Count)
+            End Using
+            Assert.Equal(before + 1, MailServers.LogCount("dovecot", "method=APOP"))
+        End Sub
+
+        <Fact>
+        Public Sub LeftMailIsReceivedOnce()
+            MailServers.Clear()
+            MailServers.Deliver(Message("Kept", "Still on the server."))
+            Using app As New AppSession(AppSession.Account("LeaveMessage", "True"))
+                Dim list As ListView = ShowFolder(app, AppSystemNodeId.Receive)
+                app.Run("menuMailReceive_Click")
+                app.Run("menuMailReceive_Click")
+                Assert.Equal(1, list.Items.Count)
+            End Using
+            Assert.Equal(1, MailServers.Count())
+        End Sub
+
+        <Fact>
+        Public Sub WrongPasswordGivesTheProgramsMessage()
+            MailServers.Clear()
+            MailServers.Deliver(Message("Locked", "Not for you."))
+            Using app As New AppSession(AppSession.Account("PopPassword", AppSession.Encrypted("wrong")))
+                Dim list As ListView = ShowFolder(app, AppSystemNodeId.Receive)
+                app.Run("menuMailReceive_Click")
+                Assert.Equal(New String() {"Cannot connect to the POP server    "}, app.Messages.ToArray())
+                Assert.Equal(0, list.Items.Count)
+            End Using
+            Assert.Equal(1, MailServers.Count())
+        End Sub
+
     End Class
 
 End Namespace
