@@ -6,7 +6,7 @@ Namespace MailMgr.Tests
     ''' <summary>Receiving and sending from the main window against the servers of tests/servers.</summary>
     Public Class ReceiveSendTests
 
-        Friend Shared Function Message(ByVal subject As String, ByVal body As String) As String
+        Friend Shared Function Message(ByVal subject As String, ByVal body As String, Optional ByVal repeat As Integer = 1) As String
             Return "From: Hanako <hanako@mailmgr.test>" & vbLf & _
                 "To: Taro <taro@mailmgr.test>" & vbLf & _
                 "Subject: " & subject & vbLf & _
@@ -14,7 +14,7 @@ Namespace MailMgr.Tests
                 "Message-ID: <" & Guid.NewGuid().ToString() & "@mailmgr.test>" & vbLf & _
                 "MIME-Version: 1.0" & vbLf & _
                 "Content-Type: text/plain; charset=us-ascii" & vbLf & vbLf & _
-                body & vbLf
+                String.Concat(Enumerable.Repeat(body & vbLf, repeat))
         End Function
 
         ''' <summary>Shows a folder of the tree as a click on it does.</summary>
@@ -160,6 +160,82 @@ Namespace MailMgr.Tests
                 Assert.Equal(0, list.Items.Count)
             End Using
             Assert.Equal(1, MailServers.Count())
+        End Sub
+
+        <Fact>
+        Public Sub SendAndReceiveRunInOneGo()
+            MailServers.Clear()
+            MailServers.Deliver(Message("Waiting", "Was already there."))
+            Using app As New AppSession()
+                WriteToSend(app, "Outgoing", "Goes out first.")
+                app.Run("menuMailSR_Click")
+                Assert.Empty(app.Messages)
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Sent).Items.Count)
+                Assert.Contains("Waiting", ShowFolder(app, AppSystemNodeId.Receive).Items(0).SubItems(1).Text)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub BreakStopsAReceiveInProgress()
+            MailServers.Clear()
+            MailServers.Deliver(Message("Large 1", New String("x"c, 76), 30000))
+            MailServers.Deliver(Message("Large 2", New String("y"c, 76), 30000))
+            Using app As New AppSession()
+                Dim list As ListView = ShowFolder(app, AppSystemNodeId.Receive)
+                ' Esc once the first message has arrived, before the second one comes.
+                Dim breaker As New Threading.Thread(Sub()
+                                                        While Directory.GetFiles(app.Folder & "/SrcMessage").Length = 0
+                                                            Threading.Thread.Sleep(2)
+                                                        End While
+                                                        CallPrivate(app.Form, "menuMailBreak_Click", Nothing, EventArgs.Empty)
+                                                    End Sub)
+                breaker.Start()
+                app.Run("menuMailReceive_Click")
+                Assert.Empty(app.Messages)
+                Assert.Equal(1, list.Items.Count)
+                ' The broken session deleted nothing; the next receive skips the one it has.
+                Assert.Equal(2, MailServers.Count())
+                app.Run("menuMailReceive_Click")
+                Assert.Equal(2, list.Items.Count)
+            End Using
+            Assert.Equal(0, MailServers.Count())
+        End Sub
+
+        <Fact>
+        Public Sub AutoReceiveShowsTheReceivedNotice()
+            MailServers.Clear()
+            MailServers.Deliver(Message("Timed", "Came by the timer."))
+            Using app As New AppSession(AppSession.Account("AutoReceive", "True", "AutoReceiveInterval", "1", "AutoReceiveDialog", "True"))
+                Assert.True(app.Field(Of Timer)("timerAutoReceive").Enabled)
+                Dim list As ListView = ShowFolder(app, AppSystemNodeId.Receive)
+                app.Run("timerAutoReceive_Tick")
+                Assert.Equal(1, list.Items.Count)
+                Assert.True(FormDlgReceived.Instance.Visible)
+                FormDlgReceived.Instance.Close()
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub SendDialsTheConfiguredEntryFirst()
+            Dim book As String = NewFolder() & "/phonebook.txt"
+            File.WriteAllText(book, "Office" & vbLf)
+            Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", book)
+            Try
+                MailServers.Clear()
+                Using app As New AppSession(AppSession.Account("ConnectDialup", "True", "ConnectEntryName", "Nowhere"))
+                    WriteToSend(app, "Dialed", "Over the modem.")
+                    app.Run("menuMailSend_Click")
+                    Assert.Equal(New String() {"Cannot begin dial-up connection.    "}, app.Messages.ToArray())
+                    Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Send).Items.Count)
+                    AppCommon.ConnectEntryName = "Office"
+                    app.Run("menuMailSend_Click")
+                    Assert.Equal(1, app.Messages.Count)
+                    Assert.True(app.Field(Of Telsano.Dialup.AwDialupLE)("_dialup").Connected)
+                    Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Sent).Items.Count)
+                End Using
+            Finally
+                Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", Nothing)
+            End Try
         End Sub
 
     End Class
