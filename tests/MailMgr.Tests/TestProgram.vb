@@ -30,6 +30,18 @@ Namespace MailMgr.Tests
             Return CType(target.GetType().GetField(name, flags).GetValue(target), T)
         End Function
 
+        ''' <summary>Answers Mono's open or save file dialog with the given file names, as typed into its name box.</summary>
+        Public Sub AnswerFileDialog(ByVal dialogForm As Windows.Forms.Form, ByVal ParamArray fileNames() As String)
+            Dim owner As Object = Member(Of Object)(dialogForm, "owner")
+            Dim box As Windows.Forms.ComboBox = Member(Of Windows.Forms.ComboBox)(owner, "fileNameComboBox")
+            If fileNames.Length = 1 Then
+                box.Text = fileNames(0)
+            Else
+                box.Text = """" & String.Join(""" """, fileNames) & """"
+            End If
+            Member(Of Windows.Forms.Button)(owner, "openSaveButton").PerformClick()
+        End Sub
+
         ''' <summary>A new empty folder for one test's data file.</summary>
         Public Function NewFolder() As String
             Dim dir As String = Path.Combine(Path.GetTempPath(), "mailmgr-test-" & Guid.NewGuid().ToString("N"))

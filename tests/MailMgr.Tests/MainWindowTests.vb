@@ -1,0 +1,118 @@
+Imports System.Windows.Forms
+Imports MailMgr
+
+Namespace MailMgr.Tests
+
+    ''' <summary>The main window's jobs on messages, attachments, folders and files, through its own handlers.</summary>
+    Public Class MainWindowTests
+
+        ''' <summary>Imports .eml files into the folder shown, as File > Import by folder does.</summary>
+        Friend Shared Function ImportMessages(ByVal app As AppSession, ByVal ParamArray messages() As String) As String
+            Dim dir As String = NewFolder()
+            For i As Integer = 0 To messages.Length - 1
+                File.WriteAllText(Path.Combine(dir, "m" & i & ".eml"), messages(i).Replace(vbLf, vbCrLf))
+            Next
+            Environment.SetEnvironmentVariable("MAILMGR_BROWSE_FOLDER", dir)
+            Try
+                app.Run("menuFileImport_Click")
+            Finally
+                Environment.SetEnvironmentVariable("MAILMGR_BROWSE_FOLDER", Nothing)
+            End Try
+            Return dir
+        End Function
+
+        ''' <summary>The message id a list item stands for.</summary>
+        Friend Shared Function MessageId(ByVal item As ListViewItem) As Guid
+            Return Member(Of Guid)(item.Tag, "MessageDataId")
+        End Function
+
+        ''' <summary>Drops a dragged list item or folder on a folder of the tree; with Ctrl it copies.</summary>
+        Friend Shared Sub DropOn(ByVal app As AppSession, ByVal dragged As Object, ByVal nodeId As Guid, ByVal copy As Boolean)
+            Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
+            tree.ExpandAll()
+            AppSession.Pump(100)
+            Dim node As TreeNode = CType(app.Run("getNode", tree.Nodes, nodeId), TreeNode)
+            Dim pt As Drawing.Point = tree.PointToScreen(New Drawing.Point(node.Bounds.X + 2, node.Bounds.Y + 2))
+            Dim effect As DragDropEffects = If(copy, DragDropEffects.Copy, DragDropEffects.Move)
+            app.Run("treeView1_DragDrop", tree, New DragEventArgs(New DataObject(dragged), If(copy, 9, 1), pt.X, pt.Y, DragDropEffects.Copy Or DragDropEffects.Move, effect))
+        End Sub
+
+        <Fact>
+        Public Sub MessagesAreImportedShownMarkedAndDeletedThroughTrash()
+            Using app As New AppSession()
+                Dim list As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                ' Import is a Professional item: behind the gate, then its own code.
+                Assert.False(app.Field(Of MenuItem)("menuFileImport").Enabled)
+                ImportMessages(app, ReceiveSendTests.Message("First", "One."), ReceiveSendTests.Message("Second", "Two."))
+                Assert.Equal(New String() {"Imports messages. Are you all right?    ", "Completed the import.    "}, app.Messages.Skip(1).ToArray())
+                Assert.Equal(2, list.Items.Count)
+
+                ReceiveSendTests.SelectMessage(list, 0)
+                Dim text As RichTextBox = app.Field(Of RichTextBox)("richDisplayText")
+                Dim subject As String = list.Items(0).SubItems(1).Text
+                Assert.Contains(If(subject = "First", "One.", "Two."), text.Text)
+                Assert.Contains("Subject: " & subject, app.Field(Of Label)("labelHeader2").Text)
+
+                app.Run("menuMailOpened_Click")
+                Assert.False(list.Items(0).Font.Bold)
+                Assert.True(CBool(AppCommon.DvMd1.Table.Rows.Find(MessageId(list.Items(0)))("md1_opened")))
+                app.Run("menuMailUnopened_Click")
+                Assert.True(list.Items(0).Font.Bold)
+
+                app.Run("menuMailSource_Click")
+                Assert.Contains("Subject: " & subject, text.Text)
+                app.Run("menuMailReloadFromSource_Click")
+                Assert.Equal(2, list.Items.Count)
+
+                ' Delete moves to the Trash Box; from there it is deleted for good after a question.
+                app.Run("menuMailDelete_Click")
+                Assert.Equal(1, list.Items.Count)
+                Dim trash As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Trash)
+                Assert.Equal(1, trash.Items.Count)
+                Dim id As Guid = MessageId(trash.Items(0))
+                ReceiveSendTests.SelectMessage(trash, 0)
+                app.Answers.Enqueue(DialogResult.No)
+                app.Run("menuMailDelete_Click")
+                Assert.Equal(1, trash.Items.Count)
+                app.Run("menuMailDelete_Click")
+                Assert.Equal(0, trash.Items.Count)
+                Assert.Equal("Mail messages are completely deleted. Are you all right?    ", app.Messages.Last())
+                Assert.False(File.Exists(AppCommon.GetSrcMessagePath(id, True).Replace("\", "/")))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub MessagesAreMovedAndCopiedByDraggingOntoAFolder()
+            Using app As New AppSession()
+                Dim list As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                ImportMessages(app, ReceiveSendTests.Message("Dragged", "Moves."))
+                ReceiveSendTests.SelectMessage(list, 0)
+                DropOn(app, list.Items(0), AppSystemNodeId.Draft, True)
+                Assert.Equal(1, ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive).Items.Count)
+                ReceiveSendTests.SelectMessage(list, 0)
+                DropOn(app, list.Items(0), AppSystemNodeId.Draft, False)
+                Assert.Equal(0, ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive).Items.Count)
+                Dim draft As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Draft)
+                Assert.Equal(2, draft.Items.Count)
+                Assert.NotEqual(MessageId(draft.Items(0)), MessageId(draft.Items(1)))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub ListIsSortedByTheClickedColumn()
+            Using app As New AppSession()
+                Dim list As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                ImportMessages(app, ReceiveSendTests.Message("Bravo", "b"), ReceiveSendTests.Message("Alpha", "a"), ReceiveSendTests.Message("Charlie", "c"))
+                ' Column clicks are a Professional item: the header does not take them.
+                Assert.Equal(ColumnHeaderStyle.Nonclickable, list.HeaderStyle)
+                app.Run("listViewMessage_ColumnClick", list, New ColumnClickEventArgs(1))
+                Dim first As String = list.Items(0).SubItems(1).Text
+                app.Run("listViewMessage_ColumnClick", list, New ColumnClickEventArgs(1))
+                Dim order As String() = list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+                Assert.Equal(If(first = "Alpha", New String() {"Charlie", "Bravo", "Alpha"}, New String() {"Alpha", "Bravo", "Charlie"}), order)
+            End Using
+        End Sub
+
+    End Class
+
+End Namespace
