@@ -40,6 +40,7 @@ Namespace MailMgr.Tests
             Global.MailMgr.AppCommon.AppSrcMessagePath = Folder & "\SrcMessage"
             Global.MailMgr.AppCommon.AppCachePath = Folder & "\Cache"
             Global.MailMgr.AppCommon.AppWorkSpacePath = Folder & "\WorkSpace"
+            Opened()
             _timer.Interval = 50
             AddHandler _timer.Tick, AddressOf answerOpenDialogs
             _timer.Start()

@@ -113,6 +113,63 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
+        ''' <summary>A message with a text file and a forwarded message attached.</summary>
+        Friend Shared Function MessageWithAttachments() As String
+            Return "From: Hanako <hanako@mailmgr.test>" & vbLf & _
+                "To: Taro <taro@mailmgr.test>" & vbLf & _
+                "Subject: Files" & vbLf & _
+                "Date: Mon, 14 Dec 2026 10:00:00 +0900" & vbLf & _
+                "MIME-Version: 1.0" & vbLf & _
+                "Content-Type: multipart/mixed; boundary=""b1""" & vbLf & vbLf & _
+                "--b1" & vbLf & "Content-Type: text/plain; charset=us-ascii" & vbLf & vbLf & "Two files attached." & vbLf & _
+                "--b1" & vbLf & "Content-Type: text/plain; name=""notes.txt""" & vbLf & _
+                "Content-Transfer-Encoding: base64" & vbLf & _
+                "Content-Disposition: attachment; filename=""notes.txt""" & vbLf & vbLf & _
+                Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes("Meeting at ten.")) & vbLf & _
+                "--b1" & vbLf & "Content-Type: message/rfc822; name=""inner.eml""" & vbLf & _
+                "Content-Disposition: attachment; filename=""inner.eml""" & vbLf & vbLf & _
+                ReceiveSendTests.Message("Inner", "Forwarded text.") & _
+                "--b1--" & vbLf
+        End Function
+
+        <Fact>
+        Public Sub AttachmentsAreOpenedSavedDevelopedAndDeleted()
+            Using app As New AppSession()
+                Dim list As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                ImportMessages(app, MessageWithAttachments())
+                ReceiveSendTests.SelectMessage(list, 0)
+                Dim parts As ListView = app.Field(Of ListView)("listViewPartMessage")
+                Assert.Equal(New String() {"notes", "inner"}, parts.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+                Assert.Contains("Two files attached.", app.Field(Of RichTextBox)("richDisplayText").Text)
+
+                parts.Items(0).Selected = True
+                app.Run("menuMailOpenAttachment_Click")
+                Dim openedPath As String = Opened().Single().Replace("\", "/")
+                Assert.EndsWith("WorkSpace/notes.txt", openedPath)
+                Assert.Equal("Meeting at ten.", File.ReadAllText(openedPath))
+
+                Dim saved As String = NewFolder() & "/kept.txt"
+                app.OnDialog = Sub(f) AnswerFileDialog(f, saved)
+                app.Run("menuMailSaveAttachment_Click")
+                Assert.Equal("Meeting at ten.", File.ReadAllText(saved))
+
+                ' Developing the attached message is a Professional item.
+                Assert.False(app.Field(Of MenuItem)("menuMailDevelopAttachedMessage").Enabled)
+                parts.Items(0).Selected = False
+                parts.Items(1).Selected = True
+                app.Run("menuMailDevelopAttachedMessage_Click")
+                Assert.Contains("Inner", list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text))
+
+                ReceiveSendTests.SelectMessage(list, list.Items.Cast(Of ListViewItem)().First(Function(i) i.SubItems(1).Text = "Files").Index)
+                parts.Items(0).Selected = True
+                app.Run("menuMailDeleteAttachment_Click")
+                Assert.Equal("Is deleted completely. Are you all right?    ", app.Messages.Last())
+                Assert.Equal(New String() {"inner"}, parts.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+                Dim id As Guid = app.Field(Of Guid)("_currentMessageDataId")
+                Assert.DoesNotContain("notes.txt", File.ReadAllText(AppCommon.GetSrcMessagePath(id, True).Replace("\", "/")))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

@@ -15,10 +15,12 @@ Namespace MailMgr.Tests
 
         Public Function CallPrivate(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
             Dim m As MethodInfo = target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            If m Is Nothing Then Throw New MissingMethodException(target.GetType().Name, name)
             Try
                 Return m.Invoke(target, args)
             Catch ex As TargetInvocationException
-                Throw ex.InnerException
+                Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+                Throw
             End Try
         End Function
 
@@ -27,7 +29,11 @@ Namespace MailMgr.Tests
             Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
             Dim p As PropertyInfo = target.GetType().GetProperty(name, flags)
             If p IsNot Nothing Then Return CType(p.GetValue(target, Nothing), T)
-            Return CType(target.GetType().GetField(name, flags).GetValue(target), T)
+            Dim type As Type = target.GetType()
+            While type.GetField(name, flags) Is Nothing
+                type = type.BaseType
+            End While
+            Return CType(type.GetField(name, flags).GetValue(target), T)
         End Function
 
         ''' <summary>Answers Mono's open or save file dialog with the given file names, as typed into its name box.</summary>
@@ -41,6 +47,24 @@ Namespace MailMgr.Tests
             End If
             Member(Of Windows.Forms.Button)(owner, "openSaveButton").PerformClick()
         End Sub
+
+        ''' <summary>What the program handed to the system to open (opener/xdg-open records it), since the last call.</summary>
+        Public Function Opened() As String()
+            Dim record As String = Environment.GetEnvironmentVariable("MAILMGR_OPENED")
+            If record Is Nothing Then
+                Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+                While Not Directory.Exists(Path.Combine(dir, "opener"))
+                    dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
+                End While
+                Environment.SetEnvironmentVariable("PATH", Path.Combine(dir, "opener") & ":" & Environment.GetEnvironmentVariable("PATH"))
+                record = Path.Combine(NewFolder(), "opened.txt")
+                Environment.SetEnvironmentVariable("MAILMGR_OPENED", record)
+            End If
+            Threading.Thread.Sleep(300)
+            Dim lines As String() = If(File.Exists(record), File.ReadAllLines(record), New String() {})
+            File.Delete(record)
+            Return lines
+        End Function
 
         ''' <summary>A new empty folder for one test's data file.</summary>
         Public Function NewFolder() As String

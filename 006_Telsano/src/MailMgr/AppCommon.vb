@@ -605,10 +605,11 @@ Public Class AppCommon
                     srcBodyText = srcBodyText.TrimEnd(vbLf)
                     srcBodyText = srcBodyText.TrimEnd(vbCr)
 
+                    ' The part cache id was made from the body with its final CRLF.
                     Dim srcCacheId As String
-                    srcCacheId = AwHash.GetHashString(srcBodyText, enc)
+                    srcCacheId = AwHash.GetHashString(strbBody.ToString, enc)
                     If (srcCacheId = "") Then
-                        srcCacheId = AwHash.GetHashString(srcBodyText, Encoding.Default)
+                        srcCacheId = AwHash.GetHashString(strbBody.ToString, Encoding.Default)
                     End If
 
                     If (srcCacheId = cacheId) Then
