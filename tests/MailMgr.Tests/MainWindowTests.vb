@@ -170,6 +170,105 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
+        ''' <summary>Makes a new folder under the folder shown and names it by label edit.</summary>
+        Friend Shared Function NewFolderNamed(ByVal app As AppSession, ByVal name As String) As TreeNode
+            Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
+            Dim parent As TreeNode = tree.SelectedNode
+            app.Run("menuFolderNew_Click")
+            Dim node As TreeNode = parent.Nodes(parent.Nodes.Count - 1)
+            app.Run("treeView1_AfterLabelEdit", tree, New NodeLabelEditEventArgs(node, name))
+            Return node
+        End Function
+
+        Private Shared Function nodeId(ByVal node As TreeNode) As Guid
+            Return Member(Of Guid)(node.Tag, "NodeId")
+        End Function
+
+        <Fact>
+        Public Sub FoldersAreMadeRenamedSortedAndDeletedThroughTrash()
+            Using app As New AppSession()
+                Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
+                ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                Dim receive As TreeNode = tree.SelectedNode
+                app.Run("menuFolderNew_Click")
+                app.Run("menuFolderNew_Click")
+                Assert.Equal(2, receive.Nodes.Count)
+                Assert.NotEqual(receive.Nodes(0).Text, receive.Nodes(1).Text)
+
+                ' A sibling's name is refused; a system folder is not renamed.
+                app.Run("treeView1_AfterLabelEdit", tree, New NodeLabelEditEventArgs(receive.Nodes(1), "Work"))
+                tree.SelectedNode = receive.Nodes(0)
+                app.Run("menuFolderRename_Click")
+                Dim edit As New NodeLabelEditEventArgs(receive.Nodes(0), "Work")
+                app.Run("treeView1_AfterLabelEdit", tree, edit)
+                Assert.True(edit.CancelEdit)
+                app.Run("treeView1_AfterLabelEdit", tree, New NodeLabelEditEventArgs(receive.Nodes(0), "Archive"))
+                tree.SelectedNode = receive
+                app.Run("menuFolderRename_Click")
+                Assert.Equal("Cannot rename of the system folders.    ", app.Messages.Last())
+
+                tree.SelectedNode = receive.Nodes(0)
+                app.Run("menuFolderSortCurrent_Click")
+                Assert.Equal(New String() {"Archive", "Work"}, receive.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+                app.Run("menuFolderSortAll_Click")
+                Assert.Equal("Archive", tree.SelectedNode.Text)
+
+                ' A folder with a message goes to the Trash Box, then is deleted for good with it.
+                Dim work As TreeNode = receive.Nodes(1)
+                Dim list As ListView = ReceiveSendTests.ShowFolder(app, nodeId(work))
+                ImportMessages(app, ReceiveSendTests.Message("Filed", "In Work."))
+                Dim id As Guid = MessageId(list.Items(0))
+                tree.SelectedNode = work
+                app.Run("menuFolderDelete_Click")
+                Dim trash As TreeNode = CType(app.Run("getNode", tree.Nodes, AppSystemNodeId.Trash), TreeNode)
+                Assert.Equal("Work", trash.Nodes(0).Text)
+                Assert.Equal(1, receive.Nodes.Count)
+                Assert.NotNull(AppCommon.DvMd1.Table.Rows.Find(id))
+                tree.SelectedNode = trash.Nodes(0)
+                app.Run("menuFolderDelete_Click")
+                Assert.Equal("Is deleted completely. Are you all right?    ", app.Messages.Last())
+                Assert.Equal(0, trash.Nodes.Count)
+                Assert.Null(AppCommon.DvMd1.Table.Rows.Find(id))
+
+                tree.SelectedNode = CType(app.Run("getNode", tree.Nodes, AppSystemNodeId.Sent), TreeNode)
+                app.Run("menuFolderDelete_Click")
+                Assert.Equal("Cannot delete the System Folder.    ", app.Messages.Last())
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub FoldersAreMovedAndCopiedByDraggingAndTrashIsEmptied()
+            Using app As New AppSession()
+                Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
+                ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                Dim project As TreeNode = NewFolderNamed(app, "Project")
+                Dim list As ListView = ReceiveSendTests.ShowFolder(app, nodeId(project))
+                ImportMessages(app, ReceiveSendTests.Message("Plan", "Step one."))
+
+                ' Ctrl copies the folder with new ids and its own copy of the message.
+                DropOn(app, project, AppSystemNodeId.Draft, True)
+                Dim draft As TreeNode = CType(app.Run("getNode", tree.Nodes, AppSystemNodeId.Draft), TreeNode)
+                Dim copy As TreeNode = draft.Nodes(0)
+                Assert.NotEqual(nodeId(project), nodeId(copy))
+                Assert.Equal(1, ReceiveSendTests.ShowFolder(app, nodeId(copy)).Items.Count)
+                Assert.Equal(1, ReceiveSendTests.ShowFolder(app, nodeId(project)).Items.Count)
+
+                ' A folder cannot be dropped into its own subfolder.
+                DropOn(app, draft, nodeId(copy), False)
+                Assert.Same(draft, CType(app.Run("getNode", tree.Nodes, AppSystemNodeId.Draft), TreeNode))
+
+                DropOn(app, project, AppSystemNodeId.Trash, False)
+                Dim trash As TreeNode = CType(app.Run("getNode", tree.Nodes, AppSystemNodeId.Trash), TreeNode)
+                Assert.Equal("Project", trash.Nodes(0).Text)
+                Assert.Null(CType(app.Run("getNode", tree.Nodes(0).Nodes(0).Nodes, nodeId(project)), TreeNode))
+
+                app.Run("menuFolderEmptyTrashBox_Click")
+                Assert.Equal("Do you empty the Trash Box?    ", app.Messages.Last())
+                Assert.Equal(0, trash.Nodes.Count)
+                Assert.Equal(1, AppCommon.DvMd1.Table.Rows.Count)
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

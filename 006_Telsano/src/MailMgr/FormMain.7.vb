@@ -234,7 +234,10 @@ Partial Public Class FormMain
 
         Cursor.Current = Cursors.WaitCursor
         If Not (Me.treeView1.SelectedNode Is Nothing) Then
+            Dim _parent As TreeNode = Me.treeView1.SelectedNode.Parent
             Me.deleteNode(Me.treeView1.SelectedNode)
+            ' A removed folder leaves no selection under Mono; its parent is selected as on Windows.
+            If Me.treeView1.SelectedNode Is Nothing Then Me.treeView1.SelectedNode = _parent
             ' Deleting a folder deletes the messages in it, so both message tables are reloaded
             ' before the list is rebuilt.
             AppCommon.DbExDataMd1.Clear()
@@ -345,6 +348,7 @@ Partial Public Class FormMain
         Do Until _nodeTrash.Nodes.Count <= 0
             _nodeTrash.Nodes(0).Remove()
         Loop
+        If Me.treeView1.SelectedNode Is Nothing Then Me.treeView1.SelectedNode = _nodeTrash
         AppCommon.DbExDataMd1.Clear()
         AppCommon.DbExDataMd1.Refill()
         AppCommon.DbExDataMd2.Clear()
