@@ -269,6 +269,159 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
+        <Fact>
+        Public Sub ExportWritesTheSelectedMessagesUnderCleanNames()
+            Using app As New AppSession()
+                Dim list As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                ImportMessages(app, ReceiveSendTests.Message("Q3: plan/budget?", "Numbers."), ReceiveSendTests.Message("Q3: plan/budget?", "More numbers."))
+                ' Export is a Professional item.
+                Assert.False(app.Field(Of MenuItem)("menuFileExport").Enabled)
+                app.Run("menuFileExport_Click")
+                Assert.Equal("There is not a target message of the export.    ", app.Messages.Last())
+                list.Items(0).Selected = True
+                list.Items(1).Selected = True
+                Dim target As String = NewFolder()
+                Environment.SetEnvironmentVariable("MAILMGR_BROWSE_FOLDER", target)
+                Try
+                    app.Run("menuFileExport_Click")
+                Finally
+                    Environment.SetEnvironmentVariable("MAILMGR_BROWSE_FOLDER", Nothing)
+                End Try
+                Assert.Equal("Completed the export.    ", app.Messages.Last())
+                Assert.Equal(New String() {"Q3_ plan_budget_(1).eml", "Q3_ plan_budget_.eml"}, Directory.GetFiles(target).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+                Assert.Contains("Subject: Q3: plan/budget?", File.ReadAllText(Path.Combine(target, "Q3_ plan_budget_.eml")))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub DataFileIsCompactedAndTemporaryFilesDeleted()
+            Using app As New AppSession()
+                ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                ImportMessages(app, MessageWithAttachments())
+                Dim cache As String = AppCommon.AppCachePath.Replace("\", "/")
+                Assert.NotEmpty(Directory.GetFiles(cache))
+                app.Run("menuFileCompact_Click")
+                Assert.Equal("Compacted the data file.    ", app.Messages.Last())
+                Assert.Equal(1, AppCommon.DvMd1.Count)
+                app.Run("menuFileDeleteTemp_Click")
+                Assert.Equal("Deleted temporary files.    ", app.Messages.Last())
+                Assert.Empty(Directory.GetFiles(cache))
+                app.Run("menuFileExit_Click")
+                Assert.True(app.Form.IsDisposed)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub LinksOpenTheEditorOrTheBrowser()
+            Using app As New AppSession()
+                Dim text As RichTextBox = app.Field(Of RichTextBox)("richDisplayText")
+                app.Run("richDisplayText_LinkClicked", text, New LinkClickedEventArgs("mailto:hanako@mailmgr.test"))
+                Dim editor As FormMailEdit = AppSession.OpenForm(Of FormMailEdit)()
+                Assert.Equal("hanako@mailmgr.test", Member(Of TextBox)(editor, "textTo").Text)
+                editor.Dispose()
+                app.Run("richDisplayText_LinkClicked", text, New LinkClickedEventArgs("www.mailmgr.test/news"))
+                app.Run("richDisplayText_LinkClicked", text, New LinkClickedEventArgs("ftp://mailmgr.test/"))
+                Assert.Equal(New String() {"http://www.mailmgr.test/news"}, Opened())
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub HelpShowsTheReadmeWebsiteAndAbout()
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Readme_En.txt"), Application.StartupPath & "/Readme_En.txt", True)
+            Using app As New AppSession()
+                app.Run("menuHelpReadme_Click")
+                app.Run("menuHelpWebsite_Click")
+                Dim shown As String() = Opened()
+                Assert.Equal(2, shown.Length)
+                Assert.Contains("MailMgr is a mail client", File.ReadAllText(shown(0).Replace("\", "/")))
+                Assert.StartsWith("http://", shown(1))
+                Assert.Empty(app.Messages)
+
+                Dim about As Form = Nothing
+                app.OnDialog = Sub(f)
+                                   about = f
+                                   f.Close()
+                               End Sub
+                app.Run("menuHelpAbout_Click")
+                Assert.Equal("MailMgr", Member(Of Label)(about, "labelProduct").Text)
+                Assert.Equal("1.0 ( 1.0.0.0 )", Member(Of Label)(about, "labelVersion").Text)
+                Assert.StartsWith("Copyright", Member(Of Label)(about, "labelCopyright").Text)
+                Assert.NotNull(Member(Of PictureBox)(about, "pictureAppIcon").Image)
+            End Using
+        End Sub
+
+        ''' <summary>Answers HTTP requests made through a proxy on this machine, one answer at a time.</summary>
+        Private Shared Function startProxy(ByVal answers As Queue(Of String)) As Integer
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            listener.Start()
+            Dim t As New Threading.Thread(Sub()
+                                              While answers.Count > 0
+                                                  Using client As Net.Sockets.TcpClient = listener.AcceptTcpClient()
+                                                      Dim reader As New StreamReader(client.GetStream())
+                                                      While reader.ReadLine() <> ""
+                                                      End While
+                                                      Dim body As String = answers.Dequeue()
+                                                      If body IsNot Nothing Then
+                                                          Dim w As New StreamWriter(client.GetStream())
+                                                          w.Write("HTTP/1.0 200 OK" & vbCrLf & "Content-Length: " & body.Length & vbCrLf & vbCrLf & body)
+                                                          w.Flush()
+                                                      End If
+                                                  End Using
+                                              End While
+                                              listener.Stop()
+                                          End Sub)
+            t.IsBackground = True
+            t.Start()
+            Return CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        End Function
+
+        <Fact>
+        Public Sub UpdateCheckTellsNewerSameOrNoAnswer()
+            Dim answers As New Queue(Of String)
+            answers.Enqueue("[Data]" & vbCrLf & "Date=2026/12/01" & vbCrLf & "Version=9.1.0.0" & vbCrLf & "URL=http://www.mailmgr.test/get" & vbCrLf)
+            answers.Enqueue("[Data]" & vbCrLf & "Version=1.0.0.0" & vbCrLf)
+            answers.Enqueue(Nothing)
+            Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & startProxy(answers) & "/")
+            Using app As New AppSession()
+                ' The update check is a Professional item.
+                Assert.False(app.Field(Of MenuItem)("menuHelpUpdateCheck").Enabled)
+                app.Answers.Enqueue(DialogResult.No)
+                app.Run("menuHelpUpdateCheck_Click")
+                app.Run("menuHelpUpdateCheck_Click")
+                app.Run("menuHelpUpdateCheck_Click")
+                Assert.Equal(3, app.Messages.Count)
+                Assert.Contains("Latest Version: 9.1.0.0", app.Messages(0))
+                Assert.StartsWith("This software is the latest.", app.Messages(1))
+                Assert.StartsWith("Can not confirm the latest release.", app.Messages(2))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub DialupBeginsAndEndsFromTheToolsMenuAndOnClose()
+            Dim book As String = NewFolder() & "/phonebook.txt"
+            File.WriteAllText(book, "Office" & vbLf)
+            Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", book)
+            Try
+                Using app As New AppSession(AppSession.Account("ConnectEntryName", "Office"))
+                    Dim dialup As Telsano.Dialup.AwDialupLE = app.Field(Of Telsano.Dialup.AwDialupLE)("_dialup")
+                    app.Run("menuToolBeginDialup_Click")
+                    Assert.True(dialup.Connected)
+                    app.Answers.Enqueue(DialogResult.No)
+                    app.Run("menuToolEndDialup_Click")
+                    Assert.True(dialup.Connected)
+                    app.Run("menuToolEndDialup_Click")
+                    Assert.False(dialup.Connected)
+                    app.Run("menuToolBeginDialup_Click")
+                    app.Form.Close()
+                    AppSession.Pump(100)
+                    Assert.Equal("Do you end dial-up connection?    ", app.Messages.Last())
+                    Assert.False(dialup.Connected)
+                End Using
+            Finally
+                Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", Nothing)
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
