@@ -11,7 +11,7 @@ Namespace MailMgr.Tests
     Public Class AppSession
         Implements IDisposable
 
-        Public ReadOnly Folder As String = NewFolder()
+        Public ReadOnly Folder As String
         Public ReadOnly Form As Global.MailMgr.FormMain
         ''' <summary>The texts of the message boxes the program showed, in order.</summary>
         Public ReadOnly Messages As New List(Of String)
@@ -29,8 +29,10 @@ Namespace MailMgr.Tests
         End Property
 
         ''' <summary>Settings of the [MailMgr] section written before the start (the account by default).</summary>
-        Public Sub New(Optional ByVal settings As Dictionary(Of String, String) = Nothing)
-            File.Delete(IniFile.Replace("\", "/"))
+        ''' <summary>With a folder of an earlier session the program starts again on its data and settings.</summary>
+        Public Sub New(Optional ByVal settings As Dictionary(Of String, String) = Nothing, Optional ByVal dataFolder As String = Nothing)
+            Folder = If(dataFolder, NewFolder())
+            If dataFolder Is Nothing Then File.Delete(IniFile.Replace("\", "/"))
             Dim ini As New AwIni(IniFile)
             If settings Is Nothing Then settings = Account()
             For Each kv As KeyValuePair(Of String, String) In settings

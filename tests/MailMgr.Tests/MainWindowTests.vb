@@ -64,8 +64,11 @@ Namespace MailMgr.Tests
                 app.Run("menuMailReloadFromSource_Click")
                 Assert.Equal(2, list.Items.Count)
 
-                ' Delete moves to the Trash Box; from there it is deleted for good after a question.
-                app.Run("menuMailDelete_Click")
+                ' Ctrl+A selects all; Del moves to the Trash Box, from where Delete removes for good after a question.
+                app.Run("listViewMessage_KeyDown", list, New KeyEventArgs(Keys.A Or Keys.Control))
+                Assert.Equal(2, list.SelectedItems.Count)
+                ReceiveSendTests.SelectMessage(list, 0)
+                app.Run("listViewMessage_KeyDown", list, New KeyEventArgs(Keys.Delete))
                 Assert.Equal(1, list.Items.Count)
                 Dim trash As ListView = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Trash)
                 Assert.Equal(1, trash.Items.Count)

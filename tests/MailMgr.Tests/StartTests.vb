@@ -19,12 +19,22 @@ Namespace MailMgr.Tests
                 Assert.Equal(5, tree.Nodes(0).Nodes.Count)
                 Assert.NotEqual(Guid.Empty, AppSystemNodeId.Receive)
                 Assert.Empty(app.Messages)
-                tree.SelectedNode = tree.Nodes(0).Nodes(1)
+                app.Field(Of ListView)("listViewMessage").Columns(7).Width = 77
+                tree.Nodes(0).Expand()
+                tree.SelectedNode = CType(app.Run("getNode", tree.Nodes, AppSystemNodeId.Send), TreeNode)
                 AppSession.Pump(100)
             End Using
             Dim ini As New AwIni(AppSession.IniFile)
-            Assert.NotEqual("", ini.GetValue("FormMain", "TreeViewSelectedNode", ""))
             Assert.NotEqual("", ini.GetValue("FormMain", "ListColWidth_7", ""))
+            ' The next start opens the same data file and restores the tree, its selection and the columns.
+            Dim sendId As Guid = AppSystemNodeId.Send
+            Using app As New AppSession(AppSession.Account(), folder)
+                Assert.Equal(sendId, AppSystemNodeId.Send)
+                Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
+                Assert.Equal(sendId, Member(Of Guid)(tree.SelectedNode.Tag, "NodeId"))
+                Assert.True(tree.Nodes(0).IsExpanded)
+                Assert.Equal(Integer.Parse(ini.GetValue("FormMain", "ListColWidth_7", "")), app.Field(Of ListView)("listViewMessage").Columns(7).Width)
+            End Using
         End Sub
 
         <Fact>
