@@ -21,6 +21,13 @@ Namespace MailMgr.Tests
         Public OnDialog As Action(Of Form)
         Private ReadOnly _timer As New Timer()
 
+        ''' <summary>The program's web requests go through a proxy on this machine, set before any is made.</summary>
+        Public Const ProxyPort As Integer = 18431
+
+        Shared Sub New()
+            Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & ProxyPort & "/")
+        End Sub
+
         Public Shared ReadOnly Property IniFile() As String
             Get
                 ' The program's Application.ProductName, as its own code sees it.

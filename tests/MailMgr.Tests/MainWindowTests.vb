@@ -353,9 +353,9 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
-        ''' <summary>Answers HTTP requests made through a proxy on this machine, one answer at a time.</summary>
-        Private Shared Function startProxy(ByVal answers As Queue(Of String)) As Integer
-            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        ''' <summary>Answers HTTP requests made through the proxy that AppSession names (http_proxy), one answer at a time.</summary>
+        Private Shared Sub startProxy(ByVal answers As Queue(Of String))
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, AppSession.ProxyPort)
             listener.Start()
             Dim t As New Threading.Thread(Sub()
                                               While answers.Count > 0
@@ -375,8 +375,7 @@ Namespace MailMgr.Tests
                                           End Sub)
             t.IsBackground = True
             t.Start()
-            Return CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        End Function
+        End Sub
 
         <Fact>
         Public Sub UpdateCheckTellsNewerSameOrNoAnswer()
@@ -384,7 +383,7 @@ Namespace MailMgr.Tests
             answers.Enqueue("[Data]" & vbCrLf & "Date=2026/12/01" & vbCrLf & "Version=9.1.0.0" & vbCrLf & "URL=http://www.mailmgr.test/get" & vbCrLf)
             answers.Enqueue("[Data]" & vbCrLf & "Version=1.0.0.0" & vbCrLf)
             answers.Enqueue(Nothing)
-            Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & startProxy(answers) & "/")
+            startProxy(answers)
             Using app As New AppSession()
                 ' The update check is a Professional item.
                 Assert.False(app.Field(Of MenuItem)("menuHelpUpdateCheck").Enabled)
