@@ -476,7 +476,7 @@ Public Class FormMailEdit
         destinationMessage.Header.AddField("X-Mailer: MailMgr " + System.Windows.Forms.Application.ProductVersion.ToString())
 
         'ボディの設定
-        destinationMessage.Body.DisplayText = Me.richDisplayText.Text.Replace(ControlChars.Lf, ControlChars.CrLf)
+        destinationMessage.Body.DisplayText = Me.richDisplayText.Text.Replace(ControlChars.CrLf, ControlChars.Lf).Replace(ControlChars.Lf, ControlChars.CrLf)
         For i = 0 To Me.listViewPartMessage.Items.Count - 1
             Dim lvtag As AppPartMessageListViewItemTag = CType(Me.listViewPartMessage.Items(i).Tag, AppPartMessageListViewItemTag)
             Dim fileName As String = lvtag.FileName
@@ -653,11 +653,10 @@ Public Class FormMailEdit
         cover.ForeColor = Me.richDisplayText.BackColor
         Me.richDisplayText.Controls.Add(cover)
         cover.BringToFront()
-        ' SendWait types into whichever control has focus, so focus and selection must be set
-        ' first.
+        ' The whole text is selected and replaced by nothing, a step the control can undo.
         Me.richDisplayText.Focus()
         Me.richDisplayText.SelectAll()
-        SendKeys.SendWait("{DELETE}")
+        Me.richDisplayText.SelectedText = ""
 
         Me.richDisplayText.AppendText(s)
 
