@@ -81,6 +81,15 @@ Namespace MailMgr.Tests
                 Assert.Equal(0, trash.Items.Count)
                 Assert.Equal("Mail messages are completely deleted. Are you all right?    ", app.Messages.Last())
                 Assert.False(File.Exists(AppCommon.GetSrcMessagePath(id, True).Replace("\", "/")))
+
+                ' The other way in is the file dialog.
+                Dim picked As String = Path.Combine(NewFolder(), "picked.eml")
+                File.WriteAllText(picked, ReceiveSendTests.Message("Third", "Three.").Replace(vbLf, vbCrLf))
+                list = ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Receive)
+                app.Answers.Enqueue(DialogResult.No)
+                app.OnDialog = Sub(f) AnswerFileDialog(f, picked)
+                app.Run("menuFileImport_Click")
+                Assert.Equal(2, list.Items.Count)
             End Using
         End Sub
 
