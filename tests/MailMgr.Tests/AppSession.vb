@@ -113,7 +113,12 @@ Namespace MailMgr.Tests
 
         ''' <summary>Runs a handler or step of FormMain as its menu, key or mouse would.</summary>
         Public Function Run(ByVal name As String, ByVal ParamArray args() As Object) As Object
-            Dim result As Object = CallPrivate(Form, name, If(args.Length = 0, New Object() {Nothing, EventArgs.Empty}, args))
+            Return RunOn(Form, name, args)
+        End Function
+
+        ''' <summary>Runs a handler or step of one of the program's windows; without arguments as a click.</summary>
+        Public Shared Function RunOn(ByVal window As Form, ByVal name As String, ByVal ParamArray args() As Object) As Object
+            Dim result As Object = CallPrivate(window, name, If(args.Length = 0, New Object() {Nothing, EventArgs.Empty}, args))
             Pump(100)
             Return result
         End Function

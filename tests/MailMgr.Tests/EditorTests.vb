@@ -22,14 +22,12 @@ Namespace MailMgr.Tests
         End Function
 
         Friend Shared Function Run(ByVal editor As Form, ByVal name As String, ByVal ParamArray args() As Object) As Object
-            Dim result As Object = CallPrivate(editor, name, If(args.Length = 0, New Object() {Nothing, EventArgs.Empty}, args))
-            AppSession.Pump(100)
-            Return result
+            Return AppSession.RunOn(editor, name, args)
         End Function
 
         ''' <summary>The message file the program wrote, as text.</summary>
-        Friend Shared Function Eml(ByVal app As AppSession, ByVal id As Guid) As String
-            Return File.ReadAllText(app.Folder & "/SrcMessage/" & id.ToString() & ".eml")
+        Friend Shared Function Eml(ByVal id As Guid) As String
+            Return File.ReadAllText(AppCommon.GetSrcMessagePath(id, True).Replace("\", "/"))
         End Function
 
         ''' <summary>A row of a table as the data file holds it now.</summary>
@@ -105,7 +103,7 @@ Namespace MailMgr.Tests
                 Assert.True(editor.IsDisposed)
                 Assert.Empty(app.Messages)
 
-                Dim message As String = Eml(app, id)
+                Dim message As String = Eml(id)
                 Assert.Contains("Subject: =?utf-8?Q?Gr=C3=BC=C3=9Fe?=", message)
                 Assert.Contains("To: =?utf-8?Q?H=C3=A4nako?= <hanako@mailmgr.test>", message)
                 Assert.Contains("Content-Type: text/plain; charset=""utf-8""" & vbCrLf & "Content-Transfer-Encoding: base64", message)
@@ -141,7 +139,7 @@ Namespace MailMgr.Tests
                 Run(editor, "menuMailSaveSend_Click")
                 Assert.Equal(New String() {"Please set a destination.    ", "Please set a subject.    "}, app.Messages.ToArray())
                 Assert.False(editor.IsDisposed)
-                Assert.False(File.Exists(app.Folder & "/SrcMessage/" & editor.SrcId.ToString() & ".eml"))
+                Assert.False(File.Exists(AppCommon.GetSrcMessagePath(editor.SrcId, True).Replace("\", "/")))
                 app.Answers.Enqueue(DialogResult.No)
                 editor.Close()
             End Using
@@ -160,7 +158,7 @@ Namespace MailMgr.Tests
                 Run(editor, "menuFileClose_Click")
                 Assert.True(editor.IsDisposed)
                 Assert.Equal(New String() {"Do you save this message to the draft?    ", "Do you save this message?    "}, app.Messages.ToArray())
-                Assert.False(File.Exists(app.Folder & "/SrcMessage/" & editor.SrcId.ToString() & ".eml"))
+                Assert.False(File.Exists(AppCommon.GetSrcMessagePath(editor.SrcId, True).Replace("\", "/")))
 
                 editor = NewEditor(app)
                 Member(Of TextBox)(editor, "textSubject").Text = "Kept"
@@ -207,7 +205,7 @@ Namespace MailMgr.Tests
                 Assert.Equal(0, ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Draft).Items.Count)
                 Assert.Equal(1, ReceiveSendTests.ShowFolder(app, AppSystemNodeId.Send).Items.Count)
                 Assert.Equal(True, Row("md1tbl", id)("md1_permitsend"))
-                Assert.Contains("To: " & MailServers.Address, Eml(app, id))
+                Assert.Contains("To: " & MailServers.Address, Eml(id))
             End Using
         End Sub
 
@@ -243,7 +241,7 @@ Namespace MailMgr.Tests
                 Run(editor, "menuMailSaveSend_Click")
                 Assert.Empty(app.Messages)
 
-                Dim message As String = Eml(app, editor.SrcId)
+                Dim message As String = Eml(editor.SrcId)
                 Assert.Contains("In-Reply-To: <m3@mailmgr.test>", message)
                 Assert.Contains(vbCrLf & ">Shall we?" & vbCrLf & ">At noon." & vbCrLf & "---", message)
                 ' Only the last of the old references is kept, then the replied message.
@@ -271,7 +269,7 @@ Namespace MailMgr.Tests
                 Assert.Equal("plan", Member(Of ListView)(editor, "listViewPartMessage").Items(0).Text)
                 Run(editor, "menuMailSaveDraft_Click")
 
-                Dim message As String = Eml(app, editor.SrcId)
+                Dim message As String = Eml(editor.SrcId)
                 Assert.DoesNotContain("In-Reply-To", message)
                 Assert.Contains("filename=""plan.txt""" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & _
                                 Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("Room 5")), message)

@@ -409,28 +409,22 @@ Namespace MailMgr.Tests
 
         <Fact>
         Public Sub DialupBeginsAndEndsFromTheToolsMenuAndOnClose()
-            Dim book As String = NewFolder() & "/phonebook.txt"
-            File.WriteAllText(book, "Office" & vbLf)
-            Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", book)
-            Try
-                Using app As New AppSession(AppSession.Account("ConnectEntryName", "Office"))
-                    Dim dialup As Telsano.Dialup.AwDialupLE = app.Field(Of Telsano.Dialup.AwDialupLE)("_dialup")
-                    app.Run("menuToolBeginDialup_Click")
-                    Assert.True(dialup.Connected)
-                    app.Answers.Enqueue(DialogResult.No)
-                    app.Run("menuToolEndDialup_Click")
-                    Assert.True(dialup.Connected)
-                    app.Run("menuToolEndDialup_Click")
-                    Assert.False(dialup.Connected)
-                    app.Run("menuToolBeginDialup_Click")
-                    app.Form.Close()
-                    AppSession.Pump(100)
-                    Assert.Equal("Do you end dial-up connection?    ", app.Messages.Last())
-                    Assert.False(dialup.Connected)
-                End Using
-            Finally
-                Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", Nothing)
-            End Try
+            UsePhonebook()
+            Using app As New AppSession(AppSession.Account("ConnectEntryName", "Office"))
+                Dim dialup As Telsano.Dialup.AwDialupLE = app.Field(Of Telsano.Dialup.AwDialupLE)("_dialup")
+                app.Run("menuToolBeginDialup_Click")
+                Assert.True(dialup.Connected)
+                app.Answers.Enqueue(DialogResult.No)
+                app.Run("menuToolEndDialup_Click")
+                Assert.True(dialup.Connected)
+                app.Run("menuToolEndDialup_Click")
+                Assert.False(dialup.Connected)
+                app.Run("menuToolBeginDialup_Click")
+                app.Form.Close()
+                AppSession.Pump(100)
+                Assert.Equal("Do you end dial-up connection?    ", app.Messages.Last())
+                Assert.False(dialup.Connected)
+            End Using
         End Sub
 
     End Class

@@ -52,8 +52,7 @@ Namespace MailMgr.Tests
 
         ''' <summary>Writes a new message in the editor and saves it to Send.</summary>
         Friend Shared Sub WriteToSend(ByVal app As AppSession, ByVal subject As String, ByVal body As String)
-            app.Run("menuMailNew_Click")
-            Dim editor As FormMailEdit = AppSession.OpenForm(Of FormMailEdit)()
+            Dim editor As FormMailEdit = EditorTests.NewEditor(app)
             Member(Of TextBox)(editor, "textTo").Text = MailServers.Address
             Member(Of TextBox)(editor, "textSubject").Text = subject
             Member(Of RichTextBox)(editor, "richDisplayText").Text = body
@@ -217,25 +216,19 @@ Namespace MailMgr.Tests
 
         <Fact>
         Public Sub SendDialsTheConfiguredEntryFirst()
-            Dim book As String = NewFolder() & "/phonebook.txt"
-            File.WriteAllText(book, "Office" & vbLf)
-            Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", book)
-            Try
-                MailServers.Clear()
-                Using app As New AppSession(AppSession.Account("ConnectDialup", "True", "ConnectEntryName", "Nowhere"))
-                    WriteToSend(app, "Dialed", "Over the modem.")
-                    app.Run("menuMailSend_Click")
-                    Assert.Equal(New String() {"Cannot begin dial-up connection.    "}, app.Messages.ToArray())
-                    Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Send).Items.Count)
-                    AppCommon.ConnectEntryName = "Office"
-                    app.Run("menuMailSend_Click")
-                    Assert.Equal(1, app.Messages.Count)
-                    Assert.True(app.Field(Of Telsano.Dialup.AwDialupLE)("_dialup").Connected)
-                    Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Sent).Items.Count)
-                End Using
-            Finally
-                Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", Nothing)
-            End Try
+            UsePhonebook()
+            MailServers.Clear()
+            Using app As New AppSession(AppSession.Account("ConnectDialup", "True", "ConnectEntryName", "Nowhere"))
+                WriteToSend(app, "Dialed", "Over the modem.")
+                app.Run("menuMailSend_Click")
+                Assert.Equal(New String() {"Cannot begin dial-up connection.    "}, app.Messages.ToArray())
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Send).Items.Count)
+                AppCommon.ConnectEntryName = "Office"
+                app.Run("menuMailSend_Click")
+                Assert.Equal(1, app.Messages.Count)
+                Assert.True(app.Field(Of Telsano.Dialup.AwDialupLE)("_dialup").Connected)
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Sent).Items.Count)
+            End Using
         End Sub
 
     End Class

@@ -66,6 +66,14 @@ Namespace MailMgr.Tests
             Return lines
         End Function
 
+        ''' <summary>Gives the dial-up stand-in a phonebook with the entries Office and Home.</summary>
+        Public Sub UsePhonebook()
+            If Environment.GetEnvironmentVariable("MAILMGR_PHONEBOOK") IsNot Nothing Then Exit Sub
+            Dim book As String = NewFolder() & "/phonebook.txt"
+            File.WriteAllLines(book, New String() {"Office", "Home"})
+            Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", book)
+        End Sub
+
         ''' <summary>A new empty folder for one test's data file.</summary>
         Public Function NewFolder() As String
             Dim dir As String = Path.Combine(Path.GetTempPath(), "mailmgr-test-" & Guid.NewGuid().ToString("N"))

@@ -29,21 +29,15 @@ Namespace MailMgr.Tests
 
         <Fact>
         Public Sub DialupDialsOnlyAPhonebookEntry()
-            Dim book As String = NewFolder() & "/phonebook.txt"
-            File.WriteAllLines(book, New String() {"Office", "Home"})
-            Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", book)
-            Try
-                Dim dialup As New AwDialupLE()
-                Assert.Equal(New String() {"Office", "Home"}, dialup.GetEntryNames())
-                Assert.False(dialup.ShowInternetDialDialog(IntPtr.Zero, "Nowhere"))
-                Assert.False(dialup.Connected)
-                Assert.True(dialup.ShowInternetDialDialog(IntPtr.Zero, "Home"))
-                Assert.True(dialup.Connected)
-                dialup.HangUp()
-                Assert.False(dialup.Connected)
-            Finally
-                Environment.SetEnvironmentVariable("MAILMGR_PHONEBOOK", Nothing)
-            End Try
+            UsePhonebook()
+            Dim dialup As New AwDialupLE()
+            Assert.Equal(New String() {"Office", "Home"}, dialup.GetEntryNames())
+            Assert.False(dialup.ShowInternetDialDialog(IntPtr.Zero, "Nowhere"))
+            Assert.False(dialup.Connected)
+            Assert.True(dialup.ShowInternetDialDialog(IntPtr.Zero, "Home"))
+            Assert.True(dialup.Connected)
+            dialup.HangUp()
+            Assert.False(dialup.Connected)
         End Sub
 
         <Fact>
