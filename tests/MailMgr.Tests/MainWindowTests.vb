@@ -26,15 +26,28 @@ Namespace MailMgr.Tests
             Return Member(Of Guid)(item.Tag, "MessageDataId")
         End Function
 
-        ''' <summary>Drops a dragged list item or folder on a folder of the tree; with Ctrl it copies.</summary>
+        ''' <summary>Holds Ctrl down or lets it go, as Mono's X11 keyboard records it.</summary>
+        Friend Shared Sub HoldCtrl(ByVal down As Boolean)
+            Dim x11 As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
+            Dim keyboard As Object = x11.GetField("Keyboard", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+            Member(Of Byte())(keyboard, "key_state_table")(&H11) = If(down, CByte(&H80), CByte(0))
+        End Sub
+
+        ''' <summary>Drags a list item or folder over a folder of the tree and drops it there, with Ctrl held to copy; Mono's drag passes KeyState 0.</summary>
         Friend Shared Sub DropOn(ByVal app As AppSession, ByVal dragged As Object, ByVal nodeId As Guid, ByVal copy As Boolean)
             Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
             tree.ExpandAll()
             AppSession.Pump(100)
             Dim node As TreeNode = CType(app.Run("getNode", tree.Nodes, nodeId), TreeNode)
             Dim pt As Drawing.Point = tree.PointToScreen(New Drawing.Point(node.Bounds.X + 2, node.Bounds.Y + 2))
-            Dim effect As DragDropEffects = If(copy, DragDropEffects.Copy, DragDropEffects.Move)
-            app.Run("treeView1_DragDrop", tree, New DragEventArgs(New DataObject(dragged), If(copy, 9, 1), pt.X, pt.Y, DragDropEffects.Copy Or DragDropEffects.Move, effect))
+            Dim drag As New DragEventArgs(New DataObject(dragged), 0, pt.X, pt.Y, DragDropEffects.Copy Or DragDropEffects.Move, DragDropEffects.None)
+            HoldCtrl(copy)
+            Try
+                app.Run("treeView1_DragOver", tree, drag)
+            Finally
+                HoldCtrl(False)
+            End Try
+            app.Run("treeView1_DragDrop", tree, drag)
         End Sub
 
         <Fact>
@@ -52,6 +65,21 @@ Namespace MailMgr.Tests
                 Dim subject As String = list.Items(0).SubItems(1).Text
                 Assert.Contains(If(subject = "First", "One.", "Two."), text.Text)
                 Assert.Contains("Subject: " & subject, app.Field(Of Label)("labelHeader2").Text)
+                ' The header strip is drawn: a Mono label whose line does not fit draws nothing.
+                Dim header As Label = app.Field(Of Label)("labelHeader1")
+                Using shot As New Drawing.Bitmap(header.Width, header.Height)
+                    header.DrawToBitmap(shot, New Drawing.Rectangle(0, 0, header.Width, header.Height))
+                    Assert.Contains(Enumerable.Range(0, header.Width), Function(x) Enumerable.Range(0, header.Height).Any(Function(y) shot.GetPixel(x, y).GetBrightness() < 0.3))
+                End Using
+                ' Down shows the next message, as a click on it does.
+                EditorTests.Activate(app.Form)
+                list.Focus()
+                CallPrivate(list, "HandleNavKeys", Keys.Down)
+                AppSession.Pump(200)
+                Assert.True(list.Items(1).Selected)
+                Assert.Contains("Subject: " & list.Items(1).SubItems(1).Text, app.Field(Of Label)("labelHeader2").Text)
+                Assert.Equal(Drawing.SystemColors.WindowText, text.ForeColor)
+                ReceiveSendTests.SelectMessage(list, 0)
 
                 app.Run("menuMailOpened_Click")
                 Assert.False(list.Items(0).Font.Bold)

@@ -20,6 +20,7 @@ Namespace MailMgr.Tests
                 Assert.NotEqual(Guid.Empty, AppSystemNodeId.Receive)
                 Assert.Empty(app.Messages)
                 app.Field(Of ListView)("listViewMessage").Columns(7).Width = 77
+                app.Form.Location = New Drawing.Point(33, 44)
                 tree.Nodes(0).Expand()
                 tree.SelectedNode = CType(app.Run("getNode", tree.Nodes, AppSystemNodeId.Send), TreeNode)
                 AppSession.Pump(100)
@@ -32,6 +33,7 @@ Namespace MailMgr.Tests
                 Assert.Equal(sendId, AppSystemNodeId.Send)
                 Dim tree As TreeView = app.Field(Of TreeView)("treeView1")
                 Assert.Equal(sendId, Member(Of Guid)(tree.SelectedNode.Tag, "NodeId"))
+                Assert.Equal(New Drawing.Point(33, 44), app.Form.Location)
                 Assert.True(tree.Nodes(0).IsExpanded)
                 Assert.Equal(Integer.Parse(ini.GetValue("FormMain", "ListColWidth_7", "")), app.Field(Of ListView)("listViewMessage").Columns(7).Width)
             End Using

@@ -525,7 +525,7 @@ Partial Public Class FormMain
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.labelHeader2.Location = New System.Drawing.Point(3, 20)
         Me.labelHeader2.Name = "labelHeader2"
-        Me.labelHeader2.Size = New System.Drawing.Size(877, 12)
+        Me.labelHeader2.Size = New System.Drawing.Size(877, 16)
         Me.labelHeader2.TabIndex = 1
         Me.labelHeader2.Text = "Subject:          Date:"
         Me.labelHeader2.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -537,7 +537,7 @@ Partial Public Class FormMain
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.labelHeader1.Location = New System.Drawing.Point(3, 3)
         Me.labelHeader1.Name = "labelHeader1"
-        Me.labelHeader1.Size = New System.Drawing.Size(877, 12)
+        Me.labelHeader1.Size = New System.Drawing.Size(877, 16)
         Me.labelHeader1.TabIndex = 0
         Me.labelHeader1.Text = "Sender:          To:"
         Me.labelHeader1.TextAlign = System.Drawing.ContentAlignment.MiddleLeft

@@ -260,8 +260,8 @@ Namespace MailMgr
 
 		Private Sub treeView1_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles treeView1.DragOver
 			' KeyState 9 is left button (1) plus Ctrl (8). Only that exact combination copies.
-			' Shift or Alt added gives 13 or 41, which moves.
-			If e.KeyState = 9 Then
+			' Shift or Alt added gives 13 or 41, which moves. Mono passes 0, so Ctrl is read alone.
+			If e.KeyState = 9 OrElse (e.KeyState = 0 AndAlso Control.ModifierKeys = Keys.Control) Then
 				e.Effect = System.Windows.Forms.DragDropEffects.Copy
 			Else
 				e.Effect = System.Windows.Forms.DragDropEffects.Move
@@ -511,7 +511,8 @@ Namespace MailMgr
 		End Sub
 
 		Private Sub listViewMessage_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles listViewMessage.SelectedIndexChanged
-			displayCurrentMessage()
+			' Shown once the event is over: Mono raises it before the keys move the focused item.
+			Me.BeginInvoke(New d_displayCurrentMessage(AddressOf displayCurrentMessage))
 			setupMenu()
 			setupControlsForCurrentEdition()
 			setupStatusBar()

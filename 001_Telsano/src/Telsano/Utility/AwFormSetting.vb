@@ -27,12 +27,14 @@ Namespace Telsano.Utility
         End Sub
 
         Public Sub RestoreLocation(ByVal target As Form)
-            Dim left As String = Me._ini.GetValue(target.Name, "Left", target.Left.ToString())
-            Dim top As String = Me._ini.GetValue(target.Name, "Top", target.Top.ToString())
+            Dim left As String = Me._ini.GetValue(target.Name, "Left", "")
+            Dim top As String = Me._ini.GetValue(target.Name, "Top", "")
 
             Try
                 target.Left = Integer.Parse(left)
                 target.Top = Integer.Parse(top)
+                ' A stored position stays: Mono applies the start position only after Load.
+                target.StartPosition = FormStartPosition.Manual
             Catch
             End Try
         End Sub
