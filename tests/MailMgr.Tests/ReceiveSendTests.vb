@@ -181,6 +181,8 @@ Namespace MailMgr.Tests
             MailServers.Deliver(Message("Large 2", New String("y"c, 76), 30000))
             Using app As New AppSession()
                 Dim list As ListView = ShowFolder(app, AppSystemNodeId.Receive)
+                ' Esc while nothing runs is dropped; the next one acts on the receive.
+                app.Run("menuMailBreak_Click")
                 ' Esc once the first message has arrived, before the second one comes.
                 Dim breaker As New Threading.Thread(Sub()
                                                         While Directory.GetFiles(app.Folder & "/SrcMessage").Length = 0
@@ -228,6 +230,32 @@ Namespace MailMgr.Tests
                 Assert.Equal(1, app.Messages.Count)
                 Assert.True(app.Field(Of Telsano.Dialup.AwDialupLE)("_dialup").Connected)
                 Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Sent).Items.Count)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub AFailedDialLeavesNoTransferWaiting()
+            UsePhonebook()
+            MailServers.Clear()
+            MailServers.Deliver(Message("Waiting", "On the server."))
+            Using app As New AppSession(AppSession.Account("ConnectDialup", "True", "ConnectEntryName", "Nowhere"))
+                WriteToSend(app, "Queued", "Not yet.")
+                app.Run("menuMailSend_Click")
+                ' The Receive after a failed Send only receives.
+                AppCommon.ConnectEntryName = "Office"
+                app.Run("menuMailReceive_Click")
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Receive).Items.Count)
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Send).Items.Count)
+                ' The Send after a failed Receive only sends.
+                app.Run("menuToolEndDialup_Click")
+                AppCommon.ConnectEntryName = "Nowhere"
+                app.Run("menuMailReceive_Click")
+                MailServers.Deliver(Message("Later", "Stays on the server."))
+                AppCommon.ConnectEntryName = "Office"
+                app.Run("menuMailSend_Click")
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Sent).Items.Count)
+                Assert.Equal(1, ShowFolder(app, AppSystemNodeId.Receive).Items.Count)
+                Assert.Equal(3, app.Messages.Count)
             End Using
         End Sub
 

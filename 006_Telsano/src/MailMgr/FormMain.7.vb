@@ -519,7 +519,10 @@ Partial Public Class FormMain
 
         If AppCommon.ConnectDialup = True Then
             If Me._permitDialup = True Then
-                If Me.dialupConnect() = False Then Exit Sub
+                If Me.dialupConnect() = False Then
+                    Me._isSendWaiting = False
+                    Exit Sub
+                End If
             End If
         End If
 
@@ -575,7 +578,10 @@ Partial Public Class FormMain
 
         If AppCommon.ConnectDialup = True Then
             If Me._permitDialup = True Then
-                If Me.dialupConnect() = False Then Exit Sub
+                If Me.dialupConnect() = False Then
+                    Me._isReceiveWaiting = False
+                    Exit Sub
+                End If
             End If
         End If
 
@@ -632,7 +638,8 @@ Partial Public Class FormMain
         ByVal e As System.EventArgs _
         ) Handles menuMailBreak.Click
 
-        Me._breakRequested = True
+        ' A break acts only on a transfer that runs; one given while idle is dropped.
+        Me._breakRequested = Me._isSending Or Me._isReceiving
 
     End Sub
 
