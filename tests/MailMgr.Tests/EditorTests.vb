@@ -320,19 +320,28 @@ Namespace MailMgr.Tests
 
         <Fact>
         Public Sub UndoAndRedoTheBody()
-            Using app As New AppSession()
+            Using app As New AppSession(AppSession.Account("AdjustLen", "20"))
                 Dim editor As FormMailEdit = NewEditor(app)
+                Activate(editor)
                 Dim body As RichTextBox = Member(Of RichTextBox)(editor, "richDisplayText")
                 body.Text = "Hello"
-                ' Typed at the end.
+                body.Focus()
                 body.SelectionStart = 5
-                body.SelectedText = " world"
+                SendKeys.SendWait(" world, how are you")
                 Run(editor, "menuEditUndo_Click")
                 Dim afterUndo As String = body.Text
                 Run(editor, "menuEditRedo_Click")
                 Assert.Equal("Hello", afterUndo)
-                Assert.Equal("Hello world", body.Text)
+                Assert.Equal("Hello world, how are you", body.Text)
                 Assert.True(body.Enabled)
+                ' Undo after an Adjust gives back the text before it, Redo the adjusted text.
+                Run(editor, "menuEditAdjustAllLeave_Click")
+                Dim adjusted As String = body.Text
+                Run(editor, "menuEditUndo_Click")
+                Assert.Equal("Hello world, how are you", body.Text)
+                Run(editor, "menuEditRedo_Click")
+                Assert.Equal(adjusted, body.Text)
+                Assert.NotEqual("Hello world, how are you", adjusted)
                 app.Answers.Enqueue(DialogResult.No)
                 editor.Close()
             End Using
@@ -342,6 +351,7 @@ Namespace MailMgr.Tests
         Public Sub AdjustTextInFourWaysStartsBehindTheGate()
             Using app As New AppSession(AppSession.Account("AdjustLen", "20"))
                 Dim editor As FormMailEdit = NewEditor(app)
+                Activate(editor)
                 Assert.False(Member(Of MenuItem)(editor, "menuEditAdjustAll").Enabled)
                 Assert.False(Member(Of MenuItem)(editor, "menuEditAdjustSelected").Enabled)
                 Dim body As RichTextBox = Member(Of RichTextBox)(editor, "richDisplayText")

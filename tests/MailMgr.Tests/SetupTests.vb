@@ -65,6 +65,34 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
+        <Fact>
+        Public Sub SignatureNamedByTypingIsTheOneDeletedAndKept()
+            Using app As New AppSession()
+                app.OnDialog = Sub(f)
+                                   Dim name As ComboBox = Member(Of ComboBox)(f, "comboSignatureName")
+                                   ' A name typed into the box, then focus leaving it: Mono's combo then selects nothing.
+                                   Dim type As Action(Of String) = Sub(t)
+                                                                       CallPrivate(Member(Of TextBox)(name, "textbox_ctrl"), "OnKeyPress", New KeyPressEventArgs(t(0)))
+                                                                       Member(Of TextBox)(name, "textbox_ctrl").Text = t
+                                                                       name.DataBindings(0).WriteValue()
+                                                                       CallPrivate(f, "comboSignatureName_Leave", name, EventArgs.Empty)
+                                                                   End Sub
+                                   Member(Of TabControl)(f, "tabControl1").SelectedTab = Member(Of TabPage)(f, "tabPage5")
+                                   For i As Integer = 1 To 3
+                                       CallPrivate(f, "buttonAdd_Click", Nothing, EventArgs.Empty)
+                                   Next
+                                   type("Gone")
+                                   CallPrivate(f, "buttonDelete_Click", Nothing, EventArgs.Empty)
+                                   name.SelectedIndex = 1
+                                   type("Work")
+                                   f.DialogResult = DialogResult.OK
+                               End Sub
+                app.Run("menuToolSetup_Click")
+                Assert.Equal(New String() {"Signature", "Work"}, AppCommon.DvSgn.Cast(Of DataRowView)().Select(Function(r) CStr(r("sgn_name"))).ToArray())
+                Assert.Equal("1", New AwIni(AppSession.IniFile).GetValue(AppCommon.MAILER_NAME, "SgnIndex", ""))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

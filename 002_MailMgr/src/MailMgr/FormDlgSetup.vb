@@ -380,7 +380,7 @@ Public Class FormDlgSetup
 
             ' [Signature]
             ' With no signature selected the index is stored as 0.
-            AppCommon.SgnIndex = Me.comboSignatureName.SelectedIndex
+            AppCommon.SgnIndex = Me._bmb.Position
             If AppCommon.SgnIndex < 0 Then
                 AppCommon.SgnIndex = 0
             End If
@@ -460,7 +460,7 @@ Public Class FormDlgSetup
         If AppCommon.DvSgn.Count = 0 Then
             Exit Sub
         End If
-        AppCommon.DbExDataSgn.DeleteRow(Me.comboSignatureName.SelectedIndex, False)
+        AppCommon.DbExDataSgn.DeleteRow(Me._bmb.Position, False)
         Me.setupControlStateSignature()
         Me.setupControlStateForCurrentEdition()
     End Sub

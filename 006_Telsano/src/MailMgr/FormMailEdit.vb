@@ -653,12 +653,13 @@ Public Class FormMailEdit
         cover.ForeColor = Me.richDisplayText.BackColor
         Me.richDisplayText.Controls.Add(cover)
         cover.BringToFront()
-        ' The whole text is selected and replaced by nothing, a step the control can undo.
+        ' The whole text is deleted by a key, a step the control can undo, then replaced. SendWait
+        ' types into whichever control has focus, so focus and selection must be set first.
         Me.richDisplayText.Focus()
         Me.richDisplayText.SelectAll()
-        Me.richDisplayText.SelectedText = ""
+        SendKeys.SendWait("{BS}")
 
-        Me.richDisplayText.AppendText(s)
+        Me.richDisplayText.SelectedText = s
 
         ' SelectionStart is restored as a number. After reflow changes the text length, it may
         ' point at a different character.
