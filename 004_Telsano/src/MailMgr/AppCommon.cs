@@ -376,9 +376,9 @@ namespace MailMgr
 						}
 						string checkHashString;
 						checkHashString = subject2Buffer.ToString().TrimEnd('\n').TrimEnd('\r');
-						string hashString = AwHash.GetHashString(checkHashString, enc);
+						string hashString = AwHash.GetHashString(subject2Buffer.ToString(), enc);
 						if (hashString == ""){
-							hashString = AwHash.GetHashString(checkHashString, Encoding.Default);
+							hashString = AwHash.GetHashString(subject2Buffer.ToString(), Encoding.Default);
 						}
 						if (hashString == cacheId){
 							foundDelAtt = true;
