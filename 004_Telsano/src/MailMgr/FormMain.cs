@@ -3748,8 +3748,11 @@ namespace MailMgr
 			}
 			finally
 			{
-				AppCommon.DbExDataMd1.Update();		// データを更新する
-				AppCommon.DbExDataMd1.Refill();		// データを読み直す
+				this.Invoke(new MethodInvoker(delegate
+				{
+					AppCommon.DbExDataMd1.Update();		// データを更新する
+					AppCommon.DbExDataMd1.Refill();		// データを読み直す
+				}));
 				// カレントノードの表示を更新する
 				if (this._currentNodeId == AppSystemNodeId.Send
 					|| this._currentNodeId == AppSystemNodeId.Sent)
@@ -3867,7 +3870,7 @@ namespace MailMgr
 					sql = sql + " WHERE uid_id = '" + hashedUidlOfMessage + "'";
 					object temp;
 					temp = adb.ExecuteScalar(sql, true);
-					if (temp != null)
+					if (temp != null && hashedUidlOfMessage != "")
 					{
 						if (AppCommon.LeaveMessage == false)
 						{
@@ -3894,12 +3897,6 @@ namespace MailMgr
 							, System.Windows.Forms.MessageBoxIcon.Asterisk);
 						break;
 					}
-					// メールを削除する
-					if (AppCommon.LeaveMessage == false)
-					{
-						this._pop.DeleteMessage(id);
-					}
-
 					Guid mdbId = Guid.NewGuid();
 					// eml ファイルを作る
 					string emlPath = AppCommon.GetSrcMessagePath(mdbId, true);
@@ -3924,6 +3921,12 @@ namespace MailMgr
 					// 受信済み UIDL を登録する
 					sql = "Insert Into uidtbl Values ('" + hashedUidlOfMessage + "')";
 					adb.Execute(sql, true);
+
+					// メールを削除する
+					if (AppCommon.LeaveMessage == false)
+					{
+						this._pop.DeleteMessage(id);
+					}
 
 					this._newReceivedCount++;
 				}
