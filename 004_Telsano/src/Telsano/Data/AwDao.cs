@@ -459,7 +459,7 @@ namespace Telsano.Data
                             line += "Short";
                             break;
                         case DAO.DataTypeEnum.dbLong:
-                            line += "Integer";
+                            line += "Long";
                             break;
                         case DAO.DataTypeEnum.dbSingle:
                             line += "Single";
