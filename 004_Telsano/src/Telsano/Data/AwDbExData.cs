@@ -574,6 +574,10 @@ namespace Telsano.Data
             {
                 row2[_editUnPkColsName[i]] = tempRow[_editUnPkColsName[i]];
             }
+            for (i = 0; i < _editPkColsName.Length; i++)
+            {
+                row2[_editPkColsName[i]] = tempRow[_editPkColsName[i]];
+            }
 
             tempRow.RejectChanges();
             for (i = 0; i < _editUnPkColsName.Length; i++)
@@ -583,6 +587,14 @@ namespace Telsano.Data
                     tempRow[_editUnPkColsName[i]].Equals(row2[_editUnPkColsName[i]]) == false)
                 {
                     tempRow[_editUnPkColsName[i]] = row2[_editUnPkColsName[i]];
+                }
+            }
+            for (i = 0; i < _editPkColsName.Length; i++)
+            {
+                if (_dv.Table.Columns[_editPkColsName[i]].ReadOnly == false &&
+                    tempRow[_editPkColsName[i]].Equals(row2[_editPkColsName[i]]) == false)
+                {
+                    tempRow[_editPkColsName[i]] = row2[_editPkColsName[i]];
                 }
             }
             tempRow.EndEdit();
@@ -604,7 +616,7 @@ namespace Telsano.Data
                 {
                     tempStr2 = tempStr2 + " AND " + _pkColsName[i2] + " = ?";
                 }
-                this._tempCommand.Parameters.AddWithValue("@" + _pkColsName[i2], tempRow[_pkColsName[i2]]);
+                this._tempCommand.Parameters.AddWithValue("@" + _pkColsName[i2], tempRow[_pkColsName[i2], DataRowVersion.Original]);
             }
             tempStr = tempStr + "SELECT * FROM " + _srcTableName + " ";
             tempStr = tempStr + "WHERE " + tempStr2;
@@ -871,7 +883,18 @@ namespace Telsano.Data
             switch (ssc)
             {
                 case AwSrcRowState.Unchanged:
-                    result = UpdateModifiedCurrent();
+                    try
+                    {
+                        _connection.Open();
+                        _dataAdapter.Update(new DataRow[] { tempRow });
+                        _connection.Close();
+                        result = true;
+                    }
+                    catch
+                    {
+                        _connection.Close();
+                        result = false;
+                    }
                     if (result == true)
                     {
                         return AwUpdateRowResult.Succeeded;
@@ -1120,6 +1143,7 @@ namespace Telsano.Data
 
             tempStr3 = "UPDATE " + _srcTableName + " SET " + tempStr1 + "WHERE " + tempStr2;
             this._updateCommand.CommandText = tempStr3;
+            this._updateCommand.Parameters.Clear();
 
             // For change
             for (changeCount = 0; changeCount < _editPkColsCount; changeCount++)
@@ -1186,6 +1210,7 @@ namespace Telsano.Data
             tempStr3 = "INSERT INTO " + _srcTableName + " (" + tempStr1 + ") ";
             tempStr3 = tempStr3 + "VALUES (" + tempStr2 + ")";
             this._insertCommand.CommandText = tempStr3;
+            this._insertCommand.Parameters.Clear();
 
             // For value
             for (whereCount = 0; whereCount < _pkColsCount; whereCount++)
@@ -1223,6 +1248,7 @@ namespace Telsano.Data
 
             tempStr2 = "DELETE FROM " + _srcTableName + " " + "WHERE " + tempStr1;
             this._deleteCommand.CommandText = tempStr2;
+            this._deleteCommand.Parameters.Clear();
 
             // For where
             for (whereCount = 0; whereCount < _pkColsCount; whereCount++)
