@@ -688,8 +688,8 @@ namespace MailMgr
 						}
 
 						string		tmpData = dataBufferTmp.ToString().TrimEnd('\n').TrimEnd('\r');
-						string		newHash = GNU.AwHash.GetHashString(tmpData, enc);
-						if(newHash == ""){ newHash = GNU.AwHash.GetHashString(tmpData, Encoding.Default); }
+						string		newHash = GNU.AwHash.GetHashString(dataBufferTmp.ToString(), enc);
+						if(newHash == ""){ newHash = GNU.AwHash.GetHashString(dataBufferTmp.ToString(), Encoding.Default); }
 						if(newHash == cacheId)
 						{
 							targetAttachmentFound = true;
