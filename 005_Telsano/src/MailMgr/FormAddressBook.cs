@@ -195,23 +195,35 @@ namespace MailMgr
 					} 
 					else if (strReadline.ToUpper().StartsWith("END"))
 					{
-						break;
+						r = _dv.Table.NewRow();
+						r.BeginEdit();
+						r["adr_id"]				= guid;
+						r["adr_name"]			= adrname;
+						r["adr_email"]			= adremail;
+						r.EndEdit();
+						_dv.Table.Rows.Add(r);
+						guid = System.Guid.NewGuid();
+						adrname = "";
+						adremail = "";
 					}
 				}
 				sr.Close();
 				sr = null;
 				GC.Collect();
 				GC.WaitForPendingFinalizers();
-				r = _dv.Table.NewRow();
-				//------------------------------------------//
-				// Add a row of data.                       //
-				//------------------------------------------//
-				r.BeginEdit();
-				r["adr_id"]				= guid;
-				r["adr_name"]			= adrname;
-				r["adr_email"]			= adremail;
-				r.EndEdit();
-				_dv.Table.Rows.Add(r);
+				if (adrname != "" || adremail != "")
+				{
+					r = _dv.Table.NewRow();
+					//------------------------------------------//
+					// Add a row of data.                       //
+					//------------------------------------------//
+					r.BeginEdit();
+					r["adr_id"]				= guid;
+					r["adr_name"]			= adrname;
+					r["adr_email"]			= adremail;
+					r.EndEdit();
+					_dv.Table.Rows.Add(r);
+				}
 				_dbExData.Update();
 				setupListViewValue();
 			}
