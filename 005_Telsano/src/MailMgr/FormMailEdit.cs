@@ -664,16 +664,23 @@ namespace MailMgr
 				mem += "Content-Disposition: attachment;\r\n";
 				mem += " " + attachFileName + CRLF;
 
-				switch (AppCommon.AttachmentEncodingType)
+				if (listViewItemTag.Encoding != null && listViewItemTag.Encoding != "")
 				{
-					case Telsano.Mail.AwContentTransferEncodingType.Base64 :
-						mem += "Content-Transfer-Encoding: base64";
-						break;
-					case Telsano.Mail.AwContentTransferEncodingType.Quoted_Printable :
-						mem += "Content-Transfer-Encoding: quoted-printable";
-						break;
-					default :
-						throw new Exception("Please select Base64 or Quoted-Printable.    ");
+					mem += "Content-Transfer-Encoding: " + listViewItemTag.Encoding;
+				}
+				else
+				{
+					switch (AppCommon.AttachmentEncodingType)
+					{
+						case Telsano.Mail.AwContentTransferEncodingType.Base64 :
+							mem += "Content-Transfer-Encoding: base64";
+							break;
+						case Telsano.Mail.AwContentTransferEncodingType.Quoted_Printable :
+							mem += "Content-Transfer-Encoding: quoted-printable";
+							break;
+						default :
+							throw new Exception("Please select Base64 or Quoted-Printable.    ");
+					}
 				}
 
 				// Cache path
