@@ -1366,7 +1366,7 @@ namespace MailMgr
 					sql += " WHERE uid_id = '" + hashUniqueId + "'";
 					Object uidCntObj = dbData.ExecuteScalar(sql, true);
 
-					if (uidCntObj != null){
+					if (hashUniqueId != "" && uidCntObj != null){
 						// delete if exists
 						if (!AppCommon.LeaveMessage){
 							_pop.DeleteMessage(j);
@@ -1418,6 +1418,11 @@ namespace MailMgr
 
 			}
 			catch{
+				if (_showErrMsg){
+					string msg = "An error occurred.    ";
+					MessageBox.Show(msg, "Confirmation",
+						MessageBoxButtons.OK, MessageBoxIcon.Information);
+				}
 			}
 			finally{
 				_pop.Close();
@@ -4018,7 +4023,12 @@ namespace MailMgr
 								MessageBoxButtons.YesNo, MessageBoxIcon.Information);
 						if (dr == DialogResult.Yes){
 							try{
-								System.Diagnostics.Process.Start(dataUrl);
+								Uri dataUri;
+								if (Uri.TryCreate(dataUrl, UriKind.Absolute, out dataUri) &&
+									(dataUri.Scheme == Uri.UriSchemeHttp || dataUri.Scheme == Uri.UriSchemeHttps))
+								{
+									System.Diagnostics.Process.Start(dataUri.AbsoluteUri);
+								}
 							}
 							catch{
 							}
