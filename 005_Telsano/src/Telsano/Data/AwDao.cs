@@ -79,6 +79,13 @@ namespace Telsano.Data
                 
                 for(int i=0; i<dbTarget.TableDefs.Count; i++)
                 {
+                    int tableAttr = dbTarget.TableDefs[i].Attributes;
+                    if((tableAttr & ((int)DAO.TableDefAttributeEnum.dbSystemObject
+                        | (int)DAO.TableDefAttributeEnum.dbAttachedTable
+                        | (int)DAO.TableDefAttributeEnum.dbAttachedODBC)) != 0)
+                    {
+                        continue;
+                    }
                     for(int j=0; j<dbTarget.TableDefs[i].Fields.Count; j++)
                     {
                         DAO.Field targetField;
