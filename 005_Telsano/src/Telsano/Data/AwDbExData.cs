@@ -336,11 +336,9 @@ namespace Telsano.Data
                 tempRow2[_editUnPkColsName[i]] = curRow[_editUnPkColsName[i]];
             }
 
-            curRow.RejectChanges();
-
             for (int i = 0; i < _editUnPkColsName.Length; i++)
             {
-                tempRow[_editUnPkColsName[i]] = curRow[_editUnPkColsName[i]];
+                tempRow[_editUnPkColsName[i]] = curRow[_editUnPkColsName[i], DataRowVersion.Original];
 
                 if (!_dv.Table.Columns[_editUnPkColsName[i]].ReadOnly
                     && !curRow[_editUnPkColsName[i]].Equals(tempRow2[_editUnPkColsName[i]]))
@@ -361,7 +359,7 @@ namespace Telsano.Data
             {
                 if (whereSql != "") whereSql += " AND ";
                 whereSql = whereSql + _pkColsName[i] + " = ?";
-                _tempCommand.Parameters.AddWithValue("@pk" + i, curRow[_pkColsName[i]]);
+                _tempCommand.Parameters.AddWithValue("@pk" + i, curRow[_pkColsName[i], DataRowVersion.Original]);
             }
 
             strSql = strSql + "SELECT * FROM " + _srcTableName + " ";
@@ -534,7 +532,7 @@ namespace Telsano.Data
             switch (GetSrcRowState(primaryKeyColsValue))
             {
                 case AwSrcRowState.Unchanged :
-                    if (UpdateModifiedCurrent())
+                    if (updateRow(curRow))
                         return AwUpdateRowResult.Succeeded;
                     else
                         return AwUpdateRowResult.Failed;
@@ -688,6 +686,22 @@ namespace Telsano.Data
 
         #region Private Methods
 
+        private bool updateRow(DataRow row)
+        {
+            try
+            {
+                _connection.Open();
+                _dataAdapter.Update(new DataRow[] { row });
+                _connection.Close();
+                return true;
+            }
+            catch
+            {
+                _connection.Close();
+                return false;
+            }
+        }
+
         private void setupUpdateCommand()
         {
             OleDbParameter param;
@@ -721,6 +735,7 @@ namespace Telsano.Data
                      + whereSql;
 
             _updateCommand.CommandText = strSql;
+            _updateCommand.Parameters.Clear();
 
             for (int i = 0; i < _editPkColsCount; i++)
             {
@@ -783,6 +798,7 @@ namespace Telsano.Data
             strSql = strSql + "VALUES (" + insertValueSql + ")";
 
             _insertCommand.CommandText = strSql;
+            _insertCommand.Parameters.Clear();
 
             for (int i = 0; i < _pkColsCount; i++)
             {
@@ -817,6 +833,7 @@ namespace Telsano.Data
             strSql = "DELETE FROM " + _srcTableName + " WHERE " + whereSql;
 
             _deleteCommand.CommandText = strSql;
+            _deleteCommand.Parameters.Clear();
 
             for (int i = 0; i < _pkColsCount; i++)
             {
