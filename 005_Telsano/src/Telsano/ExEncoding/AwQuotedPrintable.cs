@@ -223,6 +223,9 @@ namespace Telsano.ExEncoding
 			// 連結行をつなぎ直す
 			temp = temp.Replace("=\r", "");
 
+			// 残った改行をCRLFに戻す
+			temp = temp.Replace("\r", CRLF);
+
 			// 変換する
 			int i = 0;
 			while (i < temp.Length)
