@@ -94,7 +94,7 @@ namespace Telsano.Mail
 				messageWithHeaders = messageWithHeaders + "Content-Transfer-Encoding: " + this._contentTransferEncoding;
 
 				string encodedText = "";
-				Encoding sourceEnc = Encoding.Default;
+				Encoding sourceEnc = Encoding.Unicode;
 				Encoding targetEnc = this._charsetEnc;
 				byte[] sourceText = sourceEnc.GetBytes(this._displayText);
 				byte[] textInUnicode = Encoding.Convert(sourceEnc, targetEnc, sourceText);
