@@ -568,6 +568,10 @@ namespace Telsano.Mail
 			string editBR2 = System.Guid.NewGuid().ToString();
 			
 			string[] addressList = ConvertToAddressArray(fieldValue);
+			if(addressList == null)
+			{
+				addressList = new string[0];
+			}
 				
 			string regexQuote = @"("""+@"|\()(.|\n)*?("""+@"|\))";
 			Regex remReg = new Regex(regexQuote);
