@@ -216,7 +216,7 @@ namespace Telsano.Mail
 
             if (_body.PartMessages == null)
             {
-                Encoding beforeEnc = Encoding.Default;
+                Encoding beforeEnc = _charsetEnc;
                 Encoding afterEnc = _charsetEnc;
                 byte[] beforeBytes = beforeEnc.GetBytes(_body.DisplayText);
                 byte[] afterBytes = Encoding.Convert(beforeEnc, afterEnc, beforeBytes);
