@@ -521,6 +521,10 @@ namespace Telsano.Mail
                 {
                     Application.DoEvents();
                     int byteCount = _stream.Read(readBytes, 0, readBytes.Length);
+                    if (byteCount == 0)
+                    {
+                        throw new IOException();
+                    }
                     responseText += enc.GetString(readBytes, 0, byteCount);
                 }
                 while (!(responseText.EndsWith(CRLF)));
@@ -554,6 +558,10 @@ namespace Telsano.Mail
                 {
                     Application.DoEvents();
                     int byteCount = _stream.Read(readBytes, 0, readBytes.Length);
+                    if (byteCount == 0)
+                    {
+                        throw new IOException();
+                    }
                     memStrm.Write(readBytes, 0, byteCount);
                     if (5 <= byteCount)
                     {
@@ -613,6 +621,10 @@ namespace Telsano.Mail
                 {
                     Application.DoEvents();
                     int byteCount = _stream.Read(readBytes, 0, readBytes.Length);
+                    if (byteCount == 0)
+                    {
+                        throw new IOException();
+                    }
                     memStrm.Write(readBytes, 0, byteCount);
                     if (5 <= byteCount)
                     {
