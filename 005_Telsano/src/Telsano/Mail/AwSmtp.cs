@@ -204,7 +204,7 @@ namespace Telsano.Mail
                     ret = false;
                 }
                 //Preferentially, perform SMTP authentication in the authentication method in the literal order of CRAM-MD5, LOGIN, PLAIN.
-                string authMethod = "(?i)250-AUTH\\s.+?\\r\\n";
+                string authMethod = "(?i)250[- ]AUTH\\s.+?\\r\\n";
                 Regex regexAuth = new Regex(authMethod);
                 Match matchAuth = regexAuth.Match(responseText);
                 string authText = matchAuth.ToString();
@@ -505,6 +505,10 @@ namespace Telsano.Mail
                     Application.DoEvents();
                     Thread.Sleep(10);
                     byteCount = _stream.Read(readBytes, 0, readBytes.Length);
+                    if (byteCount == 0)
+                    {
+                        throw new IOException();
+                    }
                     responseText += enc.GetString(readBytes, 0, byteCount);
                 }
                 while (!(responseText.EndsWith(CRLF)));
@@ -516,12 +520,20 @@ namespace Telsano.Mail
                         Application.DoEvents();
                         Thread.Sleep(10);
                         byteCount = _stream.Read(readBytes, 0, readBytes.Length);
+                        if (byteCount == 0)
+                        {
+                            throw new IOException();
+                        }
                         responseText += enc.GetString(readBytes, 0, byteCount);
                         while (!(responseText.EndsWith(CRLF)))
                         {
                             Application.DoEvents();
                             Thread.Sleep(10);
                             byteCount = _stream.Read(readBytes, 0, readBytes.Length);
+                            if (byteCount == 0)
+                            {
+                                throw new IOException();
+                            }
                             responseText += enc.GetString(readBytes, 0, byteCount);
                         }
                     }
