@@ -649,9 +649,9 @@ Public Class AppCommon
                     ' This hash is compared with the part cache id made in
                     ' createCacheMessage_CreateAttachment, including the fallback to the default
                     ' encoding. Changing either side changes which parts can match.
-                    Dim pickedId As String = GetHashString(partBody, enc)
+                    Dim pickedId As String = GetHashString(targetBodyBuilder.ToString, enc)
                     If pickedId = "" Then
-                        pickedId = GetHashString(partBody, System.Text.Encoding.Default)
+                        pickedId = GetHashString(targetBodyBuilder.ToString, System.Text.Encoding.Default)
                     End If
 
                     If pickedId = cacheId Then
