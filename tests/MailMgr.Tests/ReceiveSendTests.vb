@@ -50,6 +50,19 @@ Namespace MailMgr.Tests
             Assert.Equal(0, MailServers.Count())
         End Sub
 
+        <Fact>
+        Public Sub AMessageThatCannotBeStoredStaysOnTheServer()
+            MailServers.Clear()
+            MailServers.Deliver(Message("Kept", "Not stored here."))
+            Using app As New AppSession()
+                Global.MailMgr.AppCommon.AppSrcMessagePath = app.Folder & "\Missing"
+                app.Run("menuMailReceive_Click")
+                Global.MailMgr.AppCommon.AppSrcMessagePath = app.Folder & "\SrcMessage"
+                Assert.Equal({"An error occurred.    "}, app.Messages)
+            End Using
+            Assert.Equal(1, MailServers.Count())
+        End Sub
+
         ''' <summary>Writes a new message in the editor and saves it to Send.</summary>
         Friend Shared Sub WriteToSend(ByVal app As AppSession, ByVal subject As String, ByVal body As String)
             Dim editor As FormMailEdit = EditorTests.NewEditor(app)

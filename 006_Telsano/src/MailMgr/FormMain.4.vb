@@ -301,8 +301,10 @@ Partial Public Class FormMain
 
         Catch
         Finally
-            AppCommon.DbExDataMd1.Update()
-            AppCommon.DbExDataMd1.Refill()
+            Me.Invoke(New MethodInvoker(Sub()
+                                            AppCommon.DbExDataMd1.Update()
+                                            AppCommon.DbExDataMd1.Refill()
+                                        End Sub))
             If _currentNodeId.Equals(AppSystemNodeId.Send) OrElse _currentNodeId.Equals(AppSystemNodeId.Sent) Then
                 setupMessageListView(False)
                 setupMessageListViewSelectedIndex(0)
@@ -426,12 +428,6 @@ Partial Public Class FormMain
                     Exit For
                 End If
 
-                ' Deletion comes only after the bytes arrived. A failed download exits the loop
-                ' and leaves the message on the server.
-                If AppCommon.LeaveMessage = False Then
-                    _pop.DeleteMessage(messageNo0)
-                End If
-
                 ' Set message
                 Dim messageId As Guid
                 messageId = Guid.NewGuid
@@ -455,11 +451,20 @@ Partial Public Class FormMain
                 sql1 = "Insert Into uidtbl Values ('" & hashId & "')"
                 dbd1.Execute(sql1, True)
 
+                ' Deletion comes only after the message is stored. A failed download exits the loop
+                ' and leaves the message on the server.
+                If AppCommon.LeaveMessage = False Then
+                    _pop.DeleteMessage(messageNo0)
+                End If
+
                 _newReceivedCount += 1
 
             Next
 
         Catch
+            If _showErrMsg = norm Then
+                MessageBox.Show("An error occurred.    ", "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            End If
         Finally
             _pop.Close()
             GC.Collect()
