@@ -290,8 +290,10 @@ Partial Public Class FormMain
             ' The thread filled its own AwDbExData, so the shared md1 data is saved and refilled
             ' here to pick up the new node ids and message ids. This block also runs after the
             ' early return on a failed connect.
-            AppCommon.DbExDataMd1.Update()
-            AppCommon.DbExDataMd1.Refill()
+            Me.Invoke(New MethodInvoker(Sub()
+                                            AppCommon.DbExDataMd1.Update()
+                                            AppCommon.DbExDataMd1.Refill()
+                                        End Sub))
 
             ' Update the list view
             If _currentNodeId = AppSystemNodeId.Send OrElse _
@@ -388,7 +390,7 @@ Partial Public Class FormMain
                 Dim hexIdRetrieved As Object = db.ExecuteScalar(msg, True)
 
                 ' If the mail message is ended, retreival is ended.
-                If hexIdRetrieved Is Nothing Then
+                If hexIdRetrieved Is Nothing OrElse hexId = "" Then
                     Dim bArry() As Byte = _pop.ReceiveMessageBytes(cnt)
                     If bArry Is Nothing Then
                         If _showErrMsg Then
@@ -397,10 +399,6 @@ Partial Public Class FormMain
                                             MessageBoxButtons.OK, MessageBoxIcon.Information)
                         End If
                         Exit For
-                    End If
-
-                    If Not AppCommon.LeaveMessage Then
-                        _pop.DeleteMessage(cnt)
                     End If
 
                     Dim newId As Guid = Guid.NewGuid
@@ -424,6 +422,10 @@ Partial Public Class FormMain
                     ' Save unique ID
                     msg = "Insert Into uidtbl Values ('" + hexId + "')"
                     db.Execute(msg, True)
+
+                    If Not AppCommon.LeaveMessage Then
+                        _pop.DeleteMessage(cnt)
+                    End If
                     _newReceivedCount += 1
                 Else
                     ' Messages that were already downloaded are still removed from the server when
@@ -434,6 +436,9 @@ Partial Public Class FormMain
                 End If
             Next
         Catch
+            If _showErrMsg Then
+                MessageBox.Show("An error occurred.    ", "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            End If
         Finally
             _pop.Close()
 

@@ -3933,6 +3933,13 @@ namespace MailMgr
 			}
 			catch
 			{
+				if (this._showErrMsg == true)
+				{
+					System.Windows.Forms.MessageBox.Show(
+						"An error occurred.    ", "Confirmation"
+						, System.Windows.Forms.MessageBoxButtons.OK
+						, System.Windows.Forms.MessageBoxIcon.Asterisk);
+				}
 			}
 			finally
 			{

@@ -1273,8 +1273,10 @@ namespace MailMgr
 			}
 			finally{
 				#region Finalization
-				AppCommon.DbExDataMd1.Update();
-				AppCommon.DbExDataMd1.Refill();
+				this.Invoke(new MethodInvoker(delegate{
+					AppCommon.DbExDataMd1.Update();
+					AppCommon.DbExDataMd1.Refill();
+				}));
 				#region When send or sent mode
 				if (_currentNodeId == AppSystemNodeId.Send || _currentNodeId == AppSystemNodeId.Sent){
 					setupMessageListView(false);
@@ -1384,9 +1386,6 @@ namespace MailMgr
 							}
 							break;
 						}
-						if (!AppCommon.LeaveMessage){
-							_pop.DeleteMessage(j);
-						}
 
 						Guid messageDataId = Guid.NewGuid();
 						AwFileProcessing.WriteBytes(AppCommon.GetSrcMessagePath(messageDataId, true), bytes);
@@ -1409,6 +1408,10 @@ namespace MailMgr
 						// Add UniqueId
 						sql = "Insert Into uidtbl Values ('" + hashUniqueId + "')";
 						dbData.Execute(sql, true);
+
+						if (!AppCommon.LeaveMessage){
+							_pop.DeleteMessage(j);
+						}
 
 						_newReceivedCount++;
 
