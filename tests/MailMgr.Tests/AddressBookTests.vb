@@ -144,13 +144,15 @@ Namespace MailMgr.Tests
                              String.Join("|", File.ReadAllLines(folder & "/Hanako.vcf")))
                 book.Close()
             End Using
+            ' A file of another program may hold several cards.
+            File.WriteAllText(folder & "/More.vcf", "BEGIN:VCARD|FN:Saburo|EMAIL:saburo@mailmgr.test|END:VCARD|BEGIN:VCARD|FN:Shiro|EMAIL:shiro@mailmgr.test|END:VCARD|".Replace("|", vbCrLf))
             Using app As New AppSession()
                 Dim book As FormAddressBook = OpenBook(app)
                 Assert.False(Member(Of MenuItem)(book, "menuFileImport").Enabled)
-                EditorTests.AnswerNextFileDialog(app, folder & "/Hanako.vcf", folder & "/Jiro.vcf")
+                EditorTests.AnswerNextFileDialog(app, folder & "/Hanako.vcf", folder & "/Jiro.vcf", folder & "/More.vcf")
                 Run(book, "menuFileImport_Click")
                 Assert.Equal(New String() {"Completed the import.    "}, app.Messages.ToArray())
-                Assert.Equal(New String() {"Hanako=hanako@mailmgr.test", "Jiro=jiro@mailmgr.test"}, Rows())
+                Assert.Equal(New String() {"Hanako=hanako@mailmgr.test", "Jiro=jiro@mailmgr.test", "Saburo=saburo@mailmgr.test", "Shiro=shiro@mailmgr.test"}, Rows())
                 Assert.Equal(Rows(), Shown(book))
                 book.Close()
             End Using

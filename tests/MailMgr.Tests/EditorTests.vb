@@ -258,7 +258,8 @@ Namespace MailMgr.Tests
                 "--b1" & vbLf & "Content-Type: text/plain; name=""plan.txt""" & vbLf & _
                 "Content-Disposition: attachment; filename=""plan.txt""" & vbLf & "Content-Transfer-Encoding: base64" & vbLf & vbLf & _
                 Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("Room 5")) & vbLf & "--b1--" & vbLf
-            Using app As New AppSession()
+            ' New attachments go as quoted-printable; the forwarded one keeps its own base64.
+            Using app As New AppSession(AppSession.Account("AttachmentEncodingIndex", "2"))
                 Dim originalId As Guid = ReceiveOne(app, original)
                 app.Run("menuMailFw_Click")
                 Dim editor As FormMailEdit = AppSession.OpenForm(Of FormMailEdit)()

@@ -132,9 +132,9 @@ Public Class FormAddressBook
 
         ' Read vCard
         Cursor.Current = Cursors.WaitCursor
-        ' Each file gives exactly one new row with a fresh Guid key. Reading stops at the first
-        ' END line, so only the first card in a file is used. A missing FN or EMAIL line leaves
-        ' "".
+        ' Each card of a file (up to its END line) gives a new row with a fresh Guid key; lines
+        ' after the last END give one more row only when they hold a name or address. A missing
+        ' FN or EMAIL line leaves "".
         For cnt As Integer = 0 To fileNames.Length - 1
             Dim uniqueKey = Guid.NewGuid
             Dim name As String = ""
@@ -149,20 +149,25 @@ Public Class FormAddressBook
                 ElseIf curentLine.ToUpper.StartsWith("EMAIL") = True Then
                     email = curentLine.Split(":")(1)
                 ElseIf curentLine.ToUpper.StartsWith("END") = True Then
-                    Exit While
+                    Dim drCard As DataRow = _dv.Table.NewRow()
+                    drCard("adr_id") = uniqueKey : drCard("adr_name") = name : drCard("adr_email") = email
+                    _dv.Table.Rows.Add(drCard)
+                    uniqueKey = Guid.NewGuid : name = "" : email = ""
                 End If
             End While
             sr.Close()
             sr = Nothing
             GC.Collect() : GC.WaitForPendingFinalizers()
 
-            Dim drTest As DataRow = _dv.Table.NewRow()
-            drTest.BeginEdit()
-            drTest("adr_id") = uniqueKey
-            drTest("adr_name") = name
-            drTest("adr_email") = email
-            drTest.EndEdit()
-            _dv.Table.Rows.Add(drTest)
+            If name <> "" OrElse email <> "" Then
+                Dim drTest As DataRow = _dv.Table.NewRow()
+                drTest.BeginEdit()
+                drTest("adr_id") = uniqueKey
+                drTest("adr_name") = name
+                drTest("adr_email") = email
+                drTest.EndEdit()
+                _dv.Table.Rows.Add(drTest)
+            End If
             ' The store is updated after every file, so files read before a failure stay saved.
             _dbExData.Update()
             setupListViewValue()

@@ -499,14 +499,18 @@ Public Class FormMailEdit
             partHeader += " " + parameterFileName + CRLF
 
             'Content-Transfer-Encodingフィールドを設定してあげる
-            Select Case AppCommon.AttachmentEncodingType
-                Case AwContentTransferEncodingType.Base64
-                    partHeader += "Content-Transfer-Encoding: base64"
-                Case AwContentTransferEncodingType.Quoted_Printable
-                    partHeader += "Content-Transfer-Encoding: quoted-printable"
-                Case Else
-                    Throw New Exception("Please select Base64 or Quoted-Printable.    ")
-            End Select
+            If lvtag.Encoding <> "" Then
+                partHeader += "Content-Transfer-Encoding: " + lvtag.Encoding
+            Else
+                Select Case AppCommon.AttachmentEncodingType
+                    Case AwContentTransferEncodingType.Base64
+                        partHeader += "Content-Transfer-Encoding: base64"
+                    Case AwContentTransferEncodingType.Quoted_Printable
+                        partHeader += "Content-Transfer-Encoding: quoted-printable"
+                    Case Else
+                        Throw New Exception("Please select Base64 or Quoted-Printable.    ")
+                End Select
+            End If
 
             'tagから取り出してあげたパートIDをキーに、キャッシュから本文を取り出して、パートメッセージとして追加する
             Dim partCacheFilePath As String
