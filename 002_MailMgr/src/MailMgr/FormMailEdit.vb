@@ -508,19 +508,23 @@ Namespace MailMgr
                 contentDescription += " " + name + CRLF
                 contentDescription = contentDescription + "Content-Disposition: attachment;" + vbCrLf
                 contentDescription += " " + filename_ + CRLF
-                ' Every part header is labelled with the current global attachment encoding, not
-                ' the encoding stored in the item's tag. Any other setting throws out of
+                ' A part header is labelled with the encoding stored in the item's tag, else with
+                ' the current global attachment encoding. Any other setting throws out of
                 ' createMessage, so nothing is written.
-                Select Case AppCommon.AttachmentEncodingType
-                    Case AwContentTransferEncodingType.Base64
-                        contentDescription += "Content-Transfer-Encoding: base64"
+                If itemTag.Encoding <> "" Then
+                    contentDescription += "Content-Transfer-Encoding: " + itemTag.Encoding
+                Else
+                    Select Case AppCommon.AttachmentEncodingType
+                        Case AwContentTransferEncodingType.Base64
+                            contentDescription += "Content-Transfer-Encoding: base64"
 
-                    Case AwContentTransferEncodingType.Quoted_Printable
-                        contentDescription += "Content-Transfer-Encoding: quoted-printable"
+                        Case AwContentTransferEncodingType.Quoted_Printable
+                            contentDescription += "Content-Transfer-Encoding: quoted-printable"
 
-                    Case Else
-                        Throw New Exception("Please select Base64 or Quoted-Printable.    ")
-                End Select
+                        Case Else
+                            Throw New Exception("Please select Base64 or Quoted-Printable.    ")
+                    End Select
+                End If
 
                 partDataFilePath = AppCommon.GetSrcMessagePartCachePath(itemTag.CacheId)
                 partDataText = AwFileProcessing.ReadText(partDataFilePath, AppCommon.CharsetEnc)

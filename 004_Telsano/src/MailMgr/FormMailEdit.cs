@@ -408,16 +408,23 @@ namespace MailMgr
                 header += "Content-Disposition: attachment;\r\n";
                 header += " " + filename + CRLF;
 
-                switch (AppCommon.AttachmentEncodingType)
+                if (tag.Encoding != null && tag.Encoding != "")
                 {
-                    case AwContentTransferEncodingType.Base64:
-                        header += "Content-Transfer-Encoding: base64";
-                        break;
-                    case AwContentTransferEncodingType.Quoted_Printable:
-                        header += "Content-Transfer-Encoding: quoted-printable";
-                        break;
-                    default:
-                        throw new Exception("Please select Base64 or Quoted-Printable.    ");
+                    header += "Content-Transfer-Encoding: " + tag.Encoding;
+                }
+                else
+                {
+                    switch (AppCommon.AttachmentEncodingType)
+                    {
+                        case AwContentTransferEncodingType.Base64:
+                            header += "Content-Transfer-Encoding: base64";
+                            break;
+                        case AwContentTransferEncodingType.Quoted_Printable:
+                            header += "Content-Transfer-Encoding: quoted-printable";
+                            break;
+                        default:
+                            throw new Exception("Please select Base64 or Quoted-Printable.    ");
+                    }
                 }
 
                 string partPath = AppCommon.GetSrcMessagePartCachePath(tag.CacheId);
