@@ -83,6 +83,7 @@ Public Class AwDbExData
         ' = ? WHERE ([Id] = ?) ", which takes four parameters.
         updateCmd = "UPDATE " & _srcTableName & " SET " & colsParms & "WHERE " & valuesParms
         _updateCommand.CommandText = updateCmd
+        _updateCommand.Parameters.Clear()
 
         Dim tempParm As OleDbParameter
 
@@ -138,6 +139,7 @@ Public Class AwDbExData
         insertCmd = "INSERT INTO " & _srcTableName & " (" & colsNameString & ") "
         insertCmd &= "VALUES (" & valuesParmsString & ")"
         _insertCommand.CommandText = insertCmd
+        _insertCommand.Parameters.Clear()
 
         Dim tempParm As OleDbParameter
 
@@ -172,6 +174,7 @@ Public Class AwDbExData
 
         deleteCmd = "DELETE FROM " & _srcTableName & " WHERE " & valuesParmString
         _deleteCommand.CommandText = deleteCmd
+        _deleteCommand.Parameters.Clear()
 
         Dim tempParm As OleDbParameter
 
@@ -556,8 +559,7 @@ Public Class AwDbExData
 
         Try
             _connection.Open()
-            ' Every row in ModifiedCurrent state is sent. UpdateRow therefore also writes other
-            ' pending edits.
+            ' Every row in ModifiedCurrent state is sent.
             _dataAdapter.Update(_ds.Tables(TABLE_NAME).Select(Nothing, Nothing, DataViewRowState.ModifiedCurrent))
             _connection.Close()
             Return True
@@ -716,14 +718,10 @@ Public Class AwDbExData
             srcNewDRow(_editUnPkColsName(i)) = dRow(_editUnPkColsName(i))
         Next
 
-        ' This round trip exposes the values last read from the source without losing the local
-        ' edits. The current non-key values are saved, RejectChanges restores the originals into
-        ' srcOldDRow, and only differing values are written back. A row with no real edits
-        ' therefore ends up Unchanged again.
-        dRow.RejectChanges()
-
+        ' The values last read from the source are the row's original version, copied into
+        ' srcOldDRow; the local edits, keys included, stay in dRow.
         For i = 0 To _editUnPkColsName.Length - 1
-            srcOldDRow(_editUnPkColsName(i)) = dRow(_editUnPkColsName(i))
+            srcOldDRow(_editUnPkColsName(i)) = dRow(_editUnPkColsName(i), DataRowVersion.Original)
 
             ' Read-only columns are skipped because assigning to them on an existing row throws.
             If _dv.Table.Columns(_editUnPkColsName(i)).ReadOnly = False Then
@@ -758,9 +756,8 @@ Public Class AwDbExData
         _tempCommand.Parameters.Clear()
 
         For i = 0 To _pkColsName.Length - 1
-            ' The key values sent here are those left in dRow after RejectChanges, which are the
-            ' values as last read from the source.
-            _tempCommand.Parameters.AddWithValue("@" & _pkColsName(i), dRow(_pkColsName(i)))
+            ' The key values sent here are the row's original ones, as last read from the source.
+            _tempCommand.Parameters.AddWithValue("@" & _pkColsName(i), dRow(_pkColsName(i), DataRowVersion.Original))
         Next
 
         Try
@@ -973,7 +970,6 @@ Public Class AwDbExData
     '                Unchanged - Row's data not be modified, so this record not need
     '                to update into source table.
     Public Function UpdateRow(ByVal primaryKeyColsValue() As Object) As AwUpdateRowResult
-        Const isUpdate As Boolean = True
         Dim dRow As DataRow
         Dim srcRState As AwSrcRowState
         Dim errMsg As String
@@ -999,11 +995,15 @@ Public Class AwDbExData
         Select Case srcRState
 
             Case AwSrcRowState.Unchanged
-                If UpdateModifiedCurrent() = isUpdate Then
+                Try
+                    _connection.Open()
+                    _dataAdapter.Update(New DataRow() {dRow})
+                    _connection.Close()
                     Return AwUpdateRowResult.Succeeded
-                Else
+                Catch
+                    _connection.Close()
                     Return AwUpdateRowResult.Failed
-                End If
+                End Try
 
             Case AwSrcRowState.Modified
                 Return AwUpdateRowResult.ConflictSrcModified
