@@ -286,18 +286,15 @@ Namespace Telsano.Data
                 rowOriginal(_editUnPkColsName(i)) = _
                     oRow(_editUnPkColsName(i))
             Next
-            ' RejectChanges rolls oRow back to the values last loaded so they can be compared with
-            ' the database; the loop below puts pending edits back. Edits to columns outside
-            ' _editUnPkColsName, key columns included, are undone here and not restored.
-            oRow.RejectChanges()
+            ' The values last loaded are oRow's original version, to be compared with the
+            ' database; the pending edits, key columns included, stay in oRow.
             For i = 0 To _editUnPkColsName.Length - 1
                 rowCurrent(_editUnPkColsName(i)) = _
-                    oRow(_editUnPkColsName(i))
+                    oRow(_editUnPkColsName(i), DataRowVersion.Original)
                 ' Read-only columns are skipped because writing one in a row that belongs to a
                 ' table throws.
                 If _dv.Table.Columns(_editUnPkColsName(i)).ReadOnly = False Then
-                    ' Only differing values are written back, so if nothing was edited the row
-                    ' stays Unchanged after the reject.
+                    ' Only differing values are written back.
                     If Not ( _
                         oRow(_editUnPkColsName(i)).Equals( _
                         rowOriginal(_editUnPkColsName(i)) _
@@ -332,7 +329,7 @@ Namespace Telsano.Data
                 End If
                 _tempCommand.Parameters.AddWithValue( _
                     "@" & _pkColsName(i), _
-                    oRow(_pkColsName(i)) _
+                    oRow(_pkColsName(i), DataRowVersion.Original) _
                     )
             Next
             sql += "SELECT * FROM " & _srcTableName & " "
@@ -500,13 +497,15 @@ Namespace Telsano.Data
             Dim rst As AwSrcRowState = GetSrcRowState(primaryKeyColsValue)
             Select Case rst
                 Case AwSrcRowState.Unchanged
-                    ' UpdateModifiedCurrent sends every Modified row in the table, so other
-                    ' pending edits are written in the same call.
-                    If UpdateModifiedCurrent() Then
+                    Try
+                        _connection.Open()
+                        _dataAdapter.Update(New DataRow() {oRow})
+                        _connection.Close()
                         Return AwUpdateRowResult.Succeeded
-                    Else
+                    Catch
+                        _connection.Close()
                         Return AwUpdateRowResult.Failed
-                    End If
+                    End Try
                 Case AwSrcRowState.Modified
                     Return AwUpdateRowResult.ConflictSrcModified
                 Case AwSrcRowState.Deleted
@@ -690,6 +689,7 @@ Namespace Telsano.Data
                 "WHERE " & _
                 sqlUnPk
             _updateCommand.CommandText = sqlUpdate
+            _updateCommand.Parameters.Clear()
             For k = 0 To _editPkColsCount - 1
                 oParam = _dataAdapter.UpdateCommand.Parameters.AddWithValue( _
                     "@" & _editPkColsName(k), _
@@ -753,6 +753,7 @@ Namespace Telsano.Data
                 " (" & sqlCol & ") "
             sqlInsert += "VALUES (" & sqlVal & ")"
             _insertCommand.CommandText = sqlInsert
+            _insertCommand.Parameters.Clear()
             ' Parameter order must match the column list built above.
             For k = 0 To _pkColsCount - 1
                 oParam = _dataAdapter.InsertCommand.Parameters.AddWithValue( _
@@ -787,6 +788,7 @@ Namespace Telsano.Data
             sqlDelete = "DELETE FROM " & _srcTableName & _
                 " WHERE " & sqlPk
             _deleteCommand.CommandText = sqlDelete
+            _deleteCommand.Parameters.Clear()
             For k = 0 To _pkColsCount - 1
                 oParam = _dataAdapter.DeleteCommand.Parameters.AddWithValue( _
                     "@_" & _pkColsName(k), _
