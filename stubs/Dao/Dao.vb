@@ -32,6 +32,12 @@ Namespace DAO
         dbRepImpExpChanges = 4
     End Enum
 
+    Public Enum TableDefAttributeEnum
+        dbAttachedODBC = 536870912
+        dbAttachedTable = 1073741824
+        dbSystemObject = -2147483646
+    End Enum
+
     Public Enum RecordsetTypeEnum
         dbOpenDynaset = 2
     End Enum
@@ -180,6 +186,8 @@ Namespace DAO
     Public Class TableDef
         Public ReadOnly Name As String
         Public ReadOnly Fields As Fields
+        ''' <summary>The file holds user tables only, none of them linked: no attribute is set.</summary>
+        Public ReadOnly Attributes As Integer
 
         Friend Sub New(ByVal name As String, ByVal fields As Fields)
             Me.Name = name

@@ -56,8 +56,10 @@ Namespace Telsano.Data
 
 				Dim indexTableDefs As Int32
 
-				' The first error ends the walk and the function returns False.
+				' The first error ends the walk and the function returns False. System and linked
+				' tables are left as they are.
 				For indexTableDefs = 0 To db.TableDefs.Count - 1
+					If (db.TableDefs(indexTableDefs).Attributes And (DAO.TableDefAttributeEnum.dbSystemObject Or DAO.TableDefAttributeEnum.dbAttachedTable Or DAO.TableDefAttributeEnum.dbAttachedODBC)) <> 0 Then Continue For
 
 					Dim indexFields As Int32
 					Dim field As DAO.Field
@@ -381,7 +383,7 @@ Namespace Telsano.Data
 						Case DAO.DataTypeEnum.dbInteger
 							colStr &= "Short"
 						Case DAO.DataTypeEnum.dbLong
-							colStr &= "Integer"
+							colStr &= "Long"
 						Case DAO.DataTypeEnum.dbSingle
 							colStr &= "Single"
 						Case DAO.DataTypeEnum.dbDouble
