@@ -65,6 +65,7 @@ Public Class AwDao
 
             ' The loop stops at the first field that raises. The method then returns False.
             For i As Integer = 0 To db.TableDefs.Count - 1
+                If (db.TableDefs(i).Attributes And (TableDefAttributeEnum.dbSystemObject Or TableDefAttributeEnum.dbAttachedTable Or TableDefAttributeEnum.dbAttachedODBC)) <> 0 Then Continue For
                 For j As Integer = 0 To db.TableDefs(i).Fields.Count - 1
                     Dim fd As Field = db.TableDefs(i).Fields(j)
 
@@ -409,7 +410,7 @@ Public Class AwDao
                     Case DataTypeEnum.dbInteger
                         colText &= "Short"
                     Case DataTypeEnum.dbLong
-                        colText &= "Integer"
+                        colText &= "Long"
                     Case DataTypeEnum.dbSingle
                         colText &= "Single"
                     Case DataTypeEnum.dbDouble

@@ -64,10 +64,11 @@ Namespace Telsano.Data
                 ' has the file open.
                 db = ws.OpenDatabase(targetFileName, True)
 
-                ' This walks every table, system tables included. Nothing is rolled back, so an
+                ' This walks every table but system and linked ones. Nothing is rolled back, so an
                 ' exception part way through leaves the earlier fields converted and still returns
                 ' False.
                 For i = 0 To db.TableDefs.Count - 1
+                    If (db.TableDefs(i).Attributes And (DAO.TableDefAttributeEnum.dbSystemObject Or DAO.TableDefAttributeEnum.dbAttachedTable Or DAO.TableDefAttributeEnum.dbAttachedODBC)) <> 0 Then Continue For
                     For f = 0 To db.TableDefs(i).Fields.Count - 1
                         field = db.TableDefs(i).Fields(f)
                         If field.Type = DAO.DataTypeEnum.dbText _
@@ -456,7 +457,7 @@ Namespace Telsano.Data
                     s = "Col" & colNum.ToString & "=" & _
                             rsDb.Fields.Item(i).Name & " "
 
-                    ' These are the text driver's type names, not DAO's: dbLong maps to Integer
+                    ' These are the text driver's type names, not DAO's: dbLong maps to Long
                     ' and dbInteger to Short. A field of any type not listed gets a line with no
                     ' type.
                     Select Case rsDb.Fields.Item(i).Type
@@ -467,7 +468,7 @@ Namespace Telsano.Data
                         Case DAO.DataTypeEnum.dbInteger
                             s = s & "Short"
                         Case DAO.DataTypeEnum.dbLong
-                            s = s & "Integer"
+                            s = s & "Long"
                         Case DAO.DataTypeEnum.dbSingle
                             s = s & "Single"
                         Case DAO.DataTypeEnum.dbDouble

@@ -55,6 +55,12 @@ namespace Telsano.Data
 
                 for (int i=0; i<db.TableDefs.Count; i++)
                 {
+                    if ((db.TableDefs[i].Attributes & ((int)DAO.TableDefAttributeEnum.dbSystemObject
+                        | (int)DAO.TableDefAttributeEnum.dbAttachedTable
+                        | (int)DAO.TableDefAttributeEnum.dbAttachedODBC)) != 0)
+                    {
+                        continue;
+                    }
                     for (int j=0; j<db.TableDefs[i].Fields.Count; j++)
                     {
                         DAO.Field field = db.TableDefs[i].Fields[j];

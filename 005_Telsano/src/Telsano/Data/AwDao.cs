@@ -458,7 +458,7 @@ namespace Telsano.Data
                             tmpStr = tmpStr + "Short" ;
                             break;
                         case (int)DAO.DataTypeEnum.dbLong:
-                            tmpStr = tmpStr + "Integer" ;
+                            tmpStr = tmpStr + "Long" ;
                             break;
                         case (int)DAO.DataTypeEnum.dbSingle:
                             tmpStr = tmpStr + "Single";
