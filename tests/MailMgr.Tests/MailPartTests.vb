@@ -12,6 +12,13 @@ Namespace MailMgr.Tests
             Assert.Equal("テスト and café", AwMessageProcessing.GetFieldValue(field))
         End Sub
 
+        <Fact>
+        Public Sub AQuotedPrintableBodyKeepsItsLineBreaks()
+            Dim message As New AwMessageRead("Content-Type: text/plain; charset=us-ascii" & vbCrLf & _
+                "Content-Transfer-Encoding: quoted-printable" & vbCrLf & vbCrLf & "line one" & vbCrLf & "line=20two=" & vbCrLf & " end", Text.Encoding.ASCII)
+            Assert.Equal("line one" & vbCrLf & "line two end", message.Body.DisplayText)
+        End Sub
+
     End Class
 
 End Namespace

@@ -272,6 +272,62 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
+        ''' <summary>A server on a free loopback port: it writes the greeting, then answers each line it
+        ''' reads (kept in heard) with what answer gives; without answer it hangs up after the greeting.</summary>
+        Private Shared Function FakeServer(ByVal greeting As String, ByVal answer As Func(Of String, String), ByVal heard As List(Of String)) As Integer
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            listener.Start()
+            Dim t As New Threading.Thread(
+                Sub()
+                    Using client As Net.Sockets.TcpClient = listener.AcceptTcpClient()
+                        listener.Stop()
+                        Dim r As New StreamReader(client.GetStream())
+                        Dim w As New StreamWriter(client.GetStream()) With {.AutoFlush = True}
+                        Dim reply As String = greeting
+                        Do
+                            w.Write(reply)
+                            Dim line As String = If(answer Is Nothing, Nothing, r.ReadLine())
+                            If line Is Nothing Then Exit Do
+                            heard.Add(line)
+                            reply = answer(line)
+                        Loop
+                    End Using
+                End Sub)
+            t.IsBackground = True
+            t.Start()
+            Return CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        End Function
+
+        <Fact>
+        Public Sub SmtpAuthOnTheLastLineOfTheEhloReplyIsUsed()
+            Dim heard As New List(Of String)
+            Dim port As Integer = FakeServer("220 fake" & vbCrLf, _
+                Function(line) If(line.StartsWith("EHLO"), "250-fake" & vbCrLf & "250 AUTH PLAIN LOGIN" & vbCrLf, _
+                               If(line.StartsWith("AUTH"), "235 ok", "250 ok") & vbCrLf), heard)
+            Using app As New AppSession(AppSession.Account("SmtpAuth", "True", "SmtpAuthPlain", "True"))
+                Dim smtp As Telsano.Mail.AwSmtp = app.Field(Of Telsano.Mail.AwSmtp)("_smtp")
+                smtp.Port = port
+                Assert.True(smtp.Connect())
+                smtp.Close()
+            End Using
+            Assert.Contains(heard, Function(line) line.StartsWith("AUTH PLAIN "))
+        End Sub
+
+        <Fact>
+        Public Sub AServerHangingUpMidLineEndsTheReceive()
+            Dim port As Integer = FakeServer("+OK", Nothing, Nothing)
+            Using app As New AppSession()
+                Dim pop As Telsano.Mail.AwPop = app.Field(Of Telsano.Mail.AwPop)("_pop")
+                pop.Port = port
+                Dim connected As Boolean = True
+                Dim t As New Threading.Thread(Sub() connected = pop.Connect())
+                t.IsBackground = True
+                t.Start()
+                Assert.True(t.Join(5000))
+                Assert.False(connected)
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

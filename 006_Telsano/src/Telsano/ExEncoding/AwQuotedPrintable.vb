@@ -186,8 +186,8 @@ Namespace Telsano.ExEncoding
         End Function
 
         ''' <summary>
-        ''' Soft breaks are dropped, and every hard break comes out as a single CR byte, whatever
-        ''' its form in the input.
+        ''' Soft breaks are dropped, and every hard break comes out as CRLF, whatever its form in
+        ''' the input.
         ''' </summary>
         Public Function DecodeToBytes(ByVal srcText As String, ByRef detectedError As Boolean) As Byte()
 
@@ -205,6 +205,7 @@ Namespace Telsano.ExEncoding
             strWork = strWork.Replace(ControlChars.Lf, ControlChars.Cr)
             ' This runs after normalising, so "=" before CRLF, LF or CR is removed alike.
             strWork = strWork.Replace("=" & ControlChars.Cr, "") ' =Cr は除去
+            strWork = strWork.Replace(ControlChars.Cr, CRLF)
             '(2 )1文字ずつループし、"="で始まる3文字はエンコードされたバイトとして処理
             n = 0
             While n < strWork.Length

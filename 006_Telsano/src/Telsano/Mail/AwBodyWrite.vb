@@ -105,11 +105,11 @@ Public Class AwBodyWrite
             tempHeader &= "Content-Transfer-Encoding: " & _contentTransferEncoding
 
             Dim tempBody As String = ""
-            Dim defaultEnc As Encoding = Encoding.Default
+            Dim defaultEnc As Encoding = Encoding.Unicode
             Dim charsetEnc As Encoding = _charsetEnc
             Dim defaultBinary() As Byte = defaultEnc.GetBytes(_displayText)
-            ' DisplayText is encoded with the system default encoding and then converted to the
-            ' target charset. Characters that charset cannot represent do not survive.
+            ' DisplayText is converted to the target charset. Characters that charset cannot
+            ' represent do not survive.
             Dim tempBodyBinary() As Byte = Encoding.Convert(defaultEnc, charsetEnc, defaultBinary)
             ' Matches on the encoding string. 7bit, 8bit and binary write the charset text
             ' unchanged.

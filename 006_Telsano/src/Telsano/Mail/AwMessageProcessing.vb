@@ -904,6 +904,7 @@ Namespace Telsano.Mail
 
             ' Input.
             Dim mailList As String() = ConvertToAddressArray(fieldValue)
+            If mailList Is Nothing Then mailList = New String() {}
 
 
             ' ==================================================

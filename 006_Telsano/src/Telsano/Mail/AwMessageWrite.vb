@@ -170,7 +170,7 @@ Public Class AwMessageWrite
 
 		' 本文
 		If (Me._body.PartMessages Is  Nothing) Then
-			Dim srcEnc      As Encoding = Encoding.Default
+			Dim srcEnc      As Encoding = Me._charsetEnc
 			Dim bodyEncode As Encoding = Me._charsetEnc
 			Dim srcByte    As Byte()   = srcEnc.GetBytes(Me._body.DisplayText)
 			Dim bodyByte   As Byte()   = Encoding.Convert(srcEnc, bodyEncode, srcByte)

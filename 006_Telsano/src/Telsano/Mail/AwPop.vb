@@ -509,6 +509,7 @@ Public Class AwPop
 			Do
 				Application.DoEvents()
 				Dim read As Integer = _stream.Read(str, 0, str.Length)
+				If (read = 0) Then Throw New IOException()
 				rslt += enc.GetString(str, 0, read)
 			Loop While (rslt.EndsWith(CRLF) = False)
 		Catch
@@ -535,6 +536,7 @@ Public Class AwPop
 			Do
 				Application.DoEvents()
 				Dim read As Integer = _stream.Read(byt, 0, byt.Length)
+				If (read = 0) Then Throw New IOException()
 				strBuf.Write(byt, 0, read)
 
 				If (5 <= read) Then
@@ -582,6 +584,7 @@ Public Class AwPop
 			Do
 				Application.DoEvents()
 				Dim read As Integer = _stream.Read(byt, 0, byt.Length)
+				If (read = 0) Then Throw New IOException()
 				strBuf.Write(byt, 0, read)
 
 				If (5 <= read) Then

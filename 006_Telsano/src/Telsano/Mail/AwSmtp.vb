@@ -207,7 +207,7 @@ Namespace Telsano.Mail
 
 
                 Dim authSupported As String
-                Dim regex1 As New Regex("(?i)250-AUTH\s.+?\r\n")
+                Dim regex1 As New Regex("(?i)250[- ]AUTH\s.+?\r\n")
                 Dim match1 As Match = regex1.Match(response)
                 authSupported = match1.ToString()
 
@@ -557,6 +557,7 @@ Namespace Telsano.Mail
                     System.Threading.Thread.Sleep(10)
 
                     recvLen = _stream.Read(src, 0, src.Length)     ' Receive a message up to the buffer size
+                    If recvLen = 0 Then Throw New IOException()
                     response += sbEnc.GetString(src, 0, recvLen)   ' Converts a byte array to a string
 
                     If response.EndsWith(CRLF) Then ' tail check
@@ -573,6 +574,7 @@ Namespace Telsano.Mail
                             System.Threading.Thread.Sleep(10)
 
                             recvLen = _stream.Read(src, 0, src.Length)
+                            If recvLen = 0 Then Throw New IOException()
                             response += sbEnc.GetString(src, 0, recvLen)
                         Loop Until response.EndsWith(CRLF)     ' tail mark
                     End While
