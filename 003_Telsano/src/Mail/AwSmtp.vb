@@ -189,7 +189,7 @@ Namespace Mail
 
                 'AwSmtp Auth
                 '"(?i)\s" matches " " and other blank character.
-                Dim sAuth As String = "(?i)250-AUTH\s.+?\r\n"
+                Dim sAuth As String = "(?i)250[- ]AUTH\s.+?\r\n"
                 Dim reAuth As New Regex(sAuth)
                 Dim m As Match = reAuth.Match(response)
                 Dim aSupported As String = m.ToString()
@@ -477,6 +477,7 @@ Namespace Mail
                     System.Windows.Forms.Application.DoEvents()
                     Threading.Thread.Sleep(10)
                     numReceived = _stream.Read(received, 0, received.Length)
+                    If numReceived = 0 Then Throw New IOException()
                     response = response + enc.GetString(received, 0, numReceived)
                 Loop Until response.EndsWith(CRLF)
 
@@ -491,6 +492,7 @@ Namespace Mail
                         System.Windows.Forms.Application.DoEvents()
                         Threading.Thread.Sleep(10)
                         numReceived = _stream.Read(received, 0, received.Length)
+                        If numReceived = 0 Then Throw New IOException()
                         response = response + enc.GetString(received, 0, numReceived)
                     Loop
                 End If

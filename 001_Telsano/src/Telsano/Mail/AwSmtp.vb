@@ -205,8 +205,8 @@ Namespace Telsano.Mail
                     result = False
                 End If
 
-                ' get "250-AUTH..." line
-                Dim authPattern As String = "(?i)250-AUTH\s.+?\r\n"
+                ' get "250-AUTH..." or, as the last line, "250 AUTH..." line
+                Dim authPattern As String = "(?i)250[- ]AUTH\s.+?\r\n"
                 Dim authRegex As New Regex(authPattern)
                 Dim authMatch As Match = authRegex.Match(retCode)
                 Dim targetLine As String = authMatch.ToString()
@@ -481,6 +481,7 @@ Namespace Telsano.Mail
                     Thread.Sleep(10)
 
                     readByte = Me._stream.Read(buffer, 0, buffer.Length)
+                    If readByte = 0 Then Throw New IOException()
                     receiveText &= asciiEncoding.GetString(buffer, 0, readByte)
                 Loop While receiveText.EndsWith(CRLF) = False
 
@@ -493,6 +494,7 @@ Namespace Telsano.Mail
                             Thread.Sleep(10)
 
                             readByte = Me._stream.Read(buffer, 0, buffer.Length)
+                            If readByte = 0 Then Throw New IOException()
                             receiveText &= asciiEncoding.GetString(buffer, 0, readByte)
                         Loop While receiveText.EndsWith(CRLF) = False
                     Loop

@@ -196,11 +196,11 @@ Namespace Telsano.ExEncoding
             Dim dstStm As New MemoryStream(1024)
 
             ' All line breaks are first reduced to CR so that a soft break "=" before CRLF, LF or
-            ' CR is removed the same way. Hard breaks stay in the output as single CR bytes, not
-            ' CRLF.
+            ' CR is removed the same way. Hard breaks then go to the output as CRLF.
             cleanText = cleanText.Replace(CRLF, ControlChars.Cr)
             cleanText = cleanText.Replace(ControlChars.Lf, ControlChars.Cr)
             cleanText = cleanText.Replace("=" & ControlChars.Cr, "")
+            cleanText = cleanText.Replace(ControlChars.Cr, CRLF)
 
             i = 0
             While i < cleanText.Length

@@ -111,9 +111,7 @@ Public Class AwBodyWrite
             ' There is no CRLF here. The one added below ends this line.
             header &= "Content-Transfer-Encoding: " & _contentTransferEncoding
             body = ""
-            ' あらかじめDisplayTextをデフォルトエンコーディングからのbyte[]にして
-            ' 格納エンコーディング(_charsetEnc)にしてから変換しないと、文字化けが起こります。
-            encFrom = System.Text.Encoding.Default
+            encFrom = System.Text.Encoding.Unicode
             encTo = _charsetEnc
             binData = System.Text.Encoding.Convert(encFrom, encTo, encFrom.GetBytes(_displayText))
 

@@ -983,9 +983,9 @@ Namespace Telsano.Mail
 
             Dim asNoReplacTmp1() As String
 
-            ' ConvertToAddressArray returns Nothing for an empty value, so fieldValue must not be
-            ' empty here.
+            ' ConvertToAddressArray returns Nothing for an empty value, which gives no addresses.
             asTmp3 = AwMessageProcessing.ConvertToAddressArray(fieldValue)
+            If asTmp3 Is Nothing Then asTmp3 = New String() {}
 
             ' Quoted strings and parenthesized comments are matched lazily, possibly across lines.
             sQuotedPattern = "(""|\()(.|\n)*?(""|\))"

@@ -235,9 +235,8 @@ Public Class AwMessageWrite
 
         '---------------------------
         If Me._body.PartMessages Is Nothing Then
-            ' DisplayText is first turned into bytes in the system ANSI code page, then converted
-            ' to the target charset. The text therefore passes through that code page.
-            Dim srUni As System.Text.Encoding = System.Text.Encoding.Default
+            ' DisplayText is converted to the target charset.
+            Dim srUni As System.Text.Encoding = Me._charsetEnc
             Dim srcCharset As System.Text.Encoding = Me._charsetEnc
             Dim uniBinary As Byte() = srUni.GetBytes(Me._body.DisplayText)
             Dim charsetBinary As Byte() = System.Text.Encoding.Convert(srUni, srcCharset, uniBinary)
