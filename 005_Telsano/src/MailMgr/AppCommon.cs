@@ -6,14 +6,11 @@ using System.Text;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
-using CPF = Telsano.Constraint;
-using CPH = Telsano.Conversion;
-using DLS = Telsano.Data;
-using ECD = Telsano.ExEncoding;
-using EFL = Telsano.Mail;
-using GCU = Telsano.Convert;
-using GIF = Telsano.IO;
-using GNU = Telsano.Utility;
+using Telsano.Data;
+using Telsano.ExEncoding;
+using Telsano.Mail;
+using Telsano.IO;
+using Telsano.Utility;
 
 namespace MailMgr
 {
@@ -32,13 +29,13 @@ namespace MailMgr
 
 		public static int			CacheKeepDays;
 
-		public static DLS.AwDbExData	DbExDataMd1;
+		public static AwDbExData	DbExDataMd1;
 		public static DataView			DvMd1;
 
-		public static DLS.AwDbExData	DbExDataMd2;
+		public static AwDbExData	DbExDataMd2;
 		public static DataView			DvMd2;
 
-		public static DLS.AwDbExData	DbExDataSgn;
+		public static AwDbExData	DbExDataSgn;
 		public static DataView			DvSgn;
 
 		public static FormMain			MainForm;
@@ -84,14 +81,14 @@ namespace MailMgr
 		public static string					Charset;
 		public static int						ContentTransferEncodingIndex;
 		public static Encoding					CharsetEnc;
-		public static EFL.AwContentTransferEncodingType	ContentTransferEncodingType;
+		public static AwContentTransferEncodingType	ContentTransferEncodingType;
 
 		public static int						FieldEncodingIndex;
 		public static int						ParameterEncodingIndex;
 		public static int						AttachmentEncodingIndex;
-		public static EFL.AwHeaderEncodingType	FieldEncodingType;
-		public static EFL.AwHeaderEncodingType	ParameterEncodingType;
-		public static EFL.AwContentTransferEncodingType	AttachmentEncodingType;
+		public static AwHeaderEncodingType	FieldEncodingType;
+		public static AwHeaderEncodingType	ParameterEncodingType;
+		public static AwContentTransferEncodingType	AttachmentEncodingType;
 
 		public static int							AdjustLen;
 
@@ -150,8 +147,8 @@ namespace MailMgr
 			enc = GetSrcMessageEncoding(id, eml);
 			if(enc == null){ enc = CharsetEnc; }
 
-			string				str = GIF.AwFileProcessing.ReadText(cacheMessagePath, enc);
-			EFL.AwMessageRead	message = new EFL.AwMessageRead(str, enc);
+			string				str = AwFileProcessing.ReadText(cacheMessagePath, enc);
+			AwMessageRead	message = new AwMessageRead(str, enc);
 
 			if(message.Body.PartMessages != null)
 			{
@@ -190,7 +187,7 @@ namespace MailMgr
 				messageBuffer.Append(str + "\r\n");
 			}
 
-			EFL.AwHeaderRead	rootHeader = new EFL.AwHeaderRead(messageBuffer.ToString(), System.Text.Encoding.ASCII);
+			AwHeaderRead	rootHeader = new AwHeaderRead(messageBuffer.ToString(), System.Text.Encoding.ASCII);
 
 			if(rootHeader.Charset != "")
 			{
@@ -221,7 +218,7 @@ namespace MailMgr
 						if(tmpStr2 == ""){ break; }
 						buf.Append(tmpStr2 + "\r\n");
 					}
-					EFL.AwHeaderRead	partHeader = new EFL.AwHeaderRead(buf.ToString(), System.Text.Encoding.ASCII);
+					AwHeaderRead	partHeader = new AwHeaderRead(buf.ToString(), System.Text.Encoding.ASCII);
 
 					if(partHeader.Charset != "")
 					{
@@ -256,7 +253,7 @@ namespace MailMgr
 				if(str == ""){ break; }
 			}
 
-			EFL.AwHeaderRead	header = new EFL.AwHeaderRead(headerBuffer.ToString(), enc);
+			AwHeaderRead	header = new AwHeaderRead(headerBuffer.ToString(), enc);
 			string				contentType = header.Content_Type;
 			string				boundary = header.Boundary;
 			string				charset = header.Charset;
@@ -303,7 +300,7 @@ namespace MailMgr
 				createCacheMessage_ReadPartMessage(sr, headerBuffer, boundary, boundary, enc, 0, ref isDisplayTextFound);
 			}
 
-			GIF.AwFileProcessing.WriteText(cacheMessagePath, enc, headerBuffer.ToString());
+			AwFileProcessing.WriteText(cacheMessagePath, enc, headerBuffer.ToString());
 
 			sr.Close();
 			sr = null;
@@ -349,7 +346,7 @@ namespace MailMgr
 						headerBuffer.Append(str + "\r\n");
 					}
 				}
-				EFL.AwHeaderRead	header = new EFL.AwHeaderRead(headerBuffer.ToString(), enc);
+				AwHeaderRead	header = new AwHeaderRead(headerBuffer.ToString(), enc);
 				string				contentType = header.Content_Type;
 				string				charset = header.Charset;
 				string				fileName = header.Filename;
@@ -440,11 +437,11 @@ namespace MailMgr
 
 		private static string		createCacheMessage_CreateAttachment(string bodyText, Encoding enc, string charSet)
 		{
-			string		partCacheId = GNU.AwHash.GetHashString(bodyText, enc);
+			string		partCacheId = AwHash.GetHashString(bodyText, enc);
 
 			if(partCacheId == "")
 			{
-				partCacheId = GNU.AwHash.GetHashString(bodyText, Encoding.Default);
+				partCacheId = AwHash.GetHashString(bodyText, Encoding.Default);
 			}
 
 			string		partCachePath = GetSrcMessagePartCachePath(partCacheId);
@@ -453,16 +450,16 @@ namespace MailMgr
 				try
 				{
 					Encoding	newEnc = Encoding.GetEncoding(charSet);
-					GIF.AwFileProcessing.WriteText(partCachePath, newEnc, bodyText);
+					AwFileProcessing.WriteText(partCachePath, newEnc, bodyText);
 				}
 				catch
 				{
-					GIF.AwFileProcessing.WriteText(partCachePath, enc, bodyText);
+					AwFileProcessing.WriteText(partCachePath, enc, bodyText);
 				}
 			}
 			else
 			{
-				GIF.AwFileProcessing.WriteText(partCachePath, enc, bodyText);
+				AwFileProcessing.WriteText(partCachePath, enc, bodyText);
 			}
 			return partCacheId;
 		}
@@ -502,15 +499,15 @@ namespace MailMgr
 
 				switch(lviTag.Encoding.ToLower())
 				{
-					case "base64":		srcBuffer = Convert.FromBase64String(GIF.AwFileProcessing.ReadText(cachePath, Encoding.ASCII));
+					case "base64":		srcBuffer = Convert.FromBase64String(AwFileProcessing.ReadText(cachePath, Encoding.ASCII));
 										break;
 
 					case "quoted-printable":
-										ECD.AwQuotedPrintable		qp = new ECD.AwQuotedPrintable();
-										srcBuffer = qp.DecodeToBytes(GIF.AwFileProcessing.ReadText(cachePath, Encoding.ASCII));
+										AwQuotedPrintable		qp = new AwQuotedPrintable();
+										srcBuffer = qp.DecodeToBytes(AwFileProcessing.ReadText(cachePath, Encoding.ASCII));
 										break;
 					
-					default:			srcBuffer = enc.GetBytes(GIF.AwFileProcessing.ReadText(cachePath, enc));
+					default:			srcBuffer = enc.GetBytes(AwFileProcessing.ReadText(cachePath, enc));
 										break;
 				}
 			}
@@ -525,10 +522,10 @@ namespace MailMgr
 			// ファイル名が長いか、またはファイル名に".exe"などの文字列が含まれるとiexplore.exeへの引数として認識されない現象の
 			// 暫定的な回避策として不正なファイル名・フォルダ名文字列を除去する。
 
-			string		fileName = GIF.AwFileProcessing.ConvertToAllowedFileName(lviTag.FileName);
+			string		fileName = AwFileProcessing.ConvertToAllowedFileName(lviTag.FileName);
 			string		exactFilePath = AppWorkSpacePath + "\\" + fileName;
 
-			bool	isCrated = GIF.AwFileProcessing.WriteBytes(exactFilePath, srcBuffer);
+			bool	isCrated = AwFileProcessing.WriteBytes(exactFilePath, srcBuffer);
 
 			if(isCrated == false)
 			{
@@ -536,7 +533,7 @@ namespace MailMgr
 				try{ str = Path.GetExtension(exactFilePath); }
 				catch{ str = ".txt"; }
 				exactFilePath = AppWorkSpacePath + "\\" + Guid.NewGuid().ToString() + str;
-				GIF.AwFileProcessing.WriteBytes(exactFilePath, srcBuffer);
+				AwFileProcessing.WriteBytes(exactFilePath, srcBuffer);
 			}
 
 			if(isOpenMode == true)
@@ -553,8 +550,8 @@ namespace MailMgr
 			}
 			else
 			{
-				string	targetFilePath = GIF.AwFileDialog.GetSaveFileName("Save", "", exactFilePath, "");
-				if(targetFilePath != "") { GIF.AwFileProcessing.Move(exactFilePath, targetFilePath); }
+				string	targetFilePath = AwFileDialog.GetSaveFileName("Save", "", exactFilePath, "");
+				if(targetFilePath != "") { AwFileProcessing.Move(exactFilePath, targetFilePath); }
 			}
 			Cursor.Current = Cursors.Default;
 		}
@@ -585,13 +582,13 @@ namespace MailMgr
 				headerBuffer.Append(str + "\r\n");
 			}
 
-			EFL.AwHeaderRead	rootHeader = new EFL.AwHeaderRead(headerBuffer.ToString(), enc);
+			AwHeaderRead	rootHeader = new AwHeaderRead(headerBuffer.ToString(), enc);
 			string rootBoundary = rootHeader.Boundary;
 
 			string rootFileName1 = rootHeader.Filename;
 			if(rootFileName1 == "")
 			{
-				string rootFileName2 = EFL.AwMessageProcessing.GetParameterValue(rootHeader.Content_Type, "name");
+				string rootFileName2 = AwMessageProcessing.GetParameterValue(rootHeader.Content_Type, "name");
 				if(rootFileName2 != ""){ rootFileName1 = rootFileName2; }
 			}
 			rootHeader = null;
@@ -614,11 +611,11 @@ namespace MailMgr
 					}
 
 					string		newBody = bodyBuffer.ToString();
-					string		newHash = GNU.AwHash.GetHashString(newBody, enc);
-					if(newHash == ""){ newHash = GNU.AwHash.GetHashString(newBody, Encoding.Default); }
+					string		newHash = AwHash.GetHashString(newBody, enc);
+					if(newHash == ""){ newHash = AwHash.GetHashString(newBody, Encoding.Default); }
 					if(newHash == cacheId)
 					{
-						string[]		headerLines = EFL.AwMessageProcessing.ConvertToFieldArray(headerBuffer.ToString());
+						string[]		headerLines = AwMessageProcessing.ConvertToFieldArray(headerBuffer.ToString());
 						headerBuffer.Length = 0;
 						bodyBuffer.Length = 0;
 
@@ -662,11 +659,11 @@ namespace MailMgr
 						bodyBufferTmp.Append(str + "\r\n");
 					}
 
-					EFL.AwHeaderRead tmpHeader = new EFL.AwHeaderRead(bodyBufferTmp.ToString(), enc);
+					AwHeaderRead tmpHeader = new AwHeaderRead(bodyBufferTmp.ToString(), enc);
 					string tmpFileName1 = tmpHeader.Filename;
 					if(tmpFileName1 == "")
 					{
-						string tmpFileName2 = EFL.AwMessageProcessing.GetParameterValue(tmpHeader.Content_Type, "name");
+						string tmpFileName2 = AwMessageProcessing.GetParameterValue(tmpHeader.Content_Type, "name");
 						if(tmpFileName2 != ""){ tmpFileName1 = tmpFileName2; }
 					}
 					tmpHeader = null;
@@ -688,8 +685,8 @@ namespace MailMgr
 						}
 
 						string		tmpData = dataBufferTmp.ToString().TrimEnd('\n').TrimEnd('\r');
-						string		newHash = GNU.AwHash.GetHashString(dataBufferTmp.ToString(), enc);
-						if(newHash == ""){ newHash = GNU.AwHash.GetHashString(dataBufferTmp.ToString(), Encoding.Default); }
+						string		newHash = AwHash.GetHashString(dataBufferTmp.ToString(), enc);
+						if(newHash == ""){ newHash = AwHash.GetHashString(dataBufferTmp.ToString(), Encoding.Default); }
 						if(newHash == cacheId)
 						{
 							targetAttachmentFound = true;
@@ -743,7 +740,7 @@ namespace MailMgr
 
 				if(nodeCount <= 1)
 				{
-					string[] headerLines = EFL.AwMessageProcessing.ConvertToFieldArray(headerBuffer.ToString());
+					string[] headerLines = AwMessageProcessing.ConvertToFieldArray(headerBuffer.ToString());
 					headerBuffer.Length = 0;
 					bodyBuffer.Length = 0;
 
@@ -879,8 +876,8 @@ namespace MailMgr
 			string		srcMessagePath = GetSrcMessagePath(id, eml);
 			string		cacheMessagePath = GetSrcMessageCachePath(id, eml);
 
-			string		srcMessage = GIF.AwFileProcessing.ReadText(cacheMessagePath, enc);
-			EFL.AwMessageRead	externalMessage = new EFL.AwMessageRead(srcMessage, enc);
+			string		srcMessage = AwFileProcessing.ReadText(cacheMessagePath, enc);
+			AwMessageRead	externalMessage = new AwMessageRead(srcMessage, enc);
 
 			if(externalMessage.Body.PartMessages == null)
 			{
@@ -1030,7 +1027,7 @@ namespace MailMgr
 				try { date2 = GetLocalDateTime(externalMessage.Header.LastReceivedDate).ToString(); }
 				catch { date2 = MaxDate.ToString(); }
 
-				date3 = GIF.AwFileProcessing.GetLastWriteTime(srcMessagePath).ToString();
+				date3 = AwFileProcessing.GetLastWriteTime(srcMessagePath).ToString();
 				isDate3Exists = true;
 			}
 			else
@@ -1065,7 +1062,7 @@ namespace MailMgr
 				row1["md1_date1"]		= date1;
 				row1["md1_date2"]		= date2;
 				row1["md1_date3"]		= date3;
-				row1["md1_size"]		= GIF.AwFileProcessing.GetSize(srcMessagePath);
+				row1["md1_size"]		= AwFileProcessing.GetSize(srcMessagePath);
 				row1["md1_attachment"]	= isAttachmentExists;
 
 				if(isDate3Exists == true)
@@ -1102,7 +1099,7 @@ namespace MailMgr
 				row1["md1_date1"]		= date1;
 				row1["md1_date2"]		= date2;
 				row1["md1_date3"]		= date3;
-				row1["md1_size"]		= GIF.AwFileProcessing.GetSize(srcMessagePath);
+				row1["md1_size"]		= AwFileProcessing.GetSize(srcMessagePath);
 				row1["md1_attachment"]	= isAttachmentExists;
 				row1["md1_nodeid"]		= nodeId;
 				row1.EndEdit();
@@ -1185,7 +1182,7 @@ namespace MailMgr
 			if(LanguageIndex == 0)
 			{
 				CharsetEnc = System.Text.Encoding.ASCII;
-				ContentTransferEncodingType = EFL.AwContentTransferEncodingType.SevenBit;
+				ContentTransferEncodingType = AwContentTransferEncodingType.SevenBit;
 				return;
 			}
 
@@ -1194,19 +1191,19 @@ namespace MailMgr
 
 			switch(ContentTransferEncodingIndex)
 			{
-				case 0:		ContentTransferEncodingType = EFL.AwContentTransferEncodingType.SevenBit;
+				case 0:		ContentTransferEncodingType = AwContentTransferEncodingType.SevenBit;
 							break;
 
-				case 1:		ContentTransferEncodingType = EFL.AwContentTransferEncodingType.EightBit;
+				case 1:		ContentTransferEncodingType = AwContentTransferEncodingType.EightBit;
 							break;
 
-				case 2:		ContentTransferEncodingType = EFL.AwContentTransferEncodingType.Base64;
+				case 2:		ContentTransferEncodingType = AwContentTransferEncodingType.Base64;
 							break;
 
-				case 3:		ContentTransferEncodingType = EFL.AwContentTransferEncodingType.Quoted_Printable;
+				case 3:		ContentTransferEncodingType = AwContentTransferEncodingType.Quoted_Printable;
 							break;
 
-				default:	ContentTransferEncodingType = EFL.AwContentTransferEncodingType.SevenBit;
+				default:	ContentTransferEncodingType = AwContentTransferEncodingType.SevenBit;
 							break;
 			}
 		}
@@ -1215,13 +1212,13 @@ namespace MailMgr
 		{
 			switch(FieldEncodingIndex)
 			{
-				case 0:		FieldEncodingType = EFL.AwHeaderEncodingType.B;
+				case 0:		FieldEncodingType = AwHeaderEncodingType.B;
 							break;
 						
-				case 1:		FieldEncodingType = EFL.AwHeaderEncodingType.B;
+				case 1:		FieldEncodingType = AwHeaderEncodingType.B;
 							break;
 				
-				case 2:		FieldEncodingType = EFL.AwHeaderEncodingType.Q;
+				case 2:		FieldEncodingType = AwHeaderEncodingType.Q;
 							break;
 			}
 		}
@@ -1230,16 +1227,16 @@ namespace MailMgr
 		{
 			switch(ParameterEncodingIndex)
 			{
-				case 0:		ParameterEncodingType = EFL.AwHeaderEncodingType.RFC2231;
+				case 0:		ParameterEncodingType = AwHeaderEncodingType.RFC2231;
 							break;
 						
-				case 1:		ParameterEncodingType = EFL.AwHeaderEncodingType.B;
+				case 1:		ParameterEncodingType = AwHeaderEncodingType.B;
 							break;
 				
-				case 2:		ParameterEncodingType = EFL.AwHeaderEncodingType.Q;
+				case 2:		ParameterEncodingType = AwHeaderEncodingType.Q;
 							break;
 				
-				case 3:		ParameterEncodingType = EFL.AwHeaderEncodingType.RFC2231;
+				case 3:		ParameterEncodingType = AwHeaderEncodingType.RFC2231;
 							break;
 			}
 		}
@@ -1249,10 +1246,10 @@ namespace MailMgr
 			switch(AttachmentEncodingIndex)
 			{
 				case 0:
-				case 1:		AttachmentEncodingType = EFL.AwContentTransferEncodingType.Base64;
+				case 1:		AttachmentEncodingType = AwContentTransferEncodingType.Base64;
 							break;
 
-				case 2:		AttachmentEncodingType = EFL.AwContentTransferEncodingType.Quoted_Printable;
+				case 2:		AttachmentEncodingType = AwContentTransferEncodingType.Quoted_Printable;
 							break;
 			}
 		}
