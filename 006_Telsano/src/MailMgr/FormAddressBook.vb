@@ -160,13 +160,13 @@ Public Class FormAddressBook
             GC.Collect() : GC.WaitForPendingFinalizers()
 
             If name <> "" OrElse email <> "" Then
-                Dim drTest As DataRow = _dv.Table.NewRow()
-                drTest.BeginEdit()
-                drTest("adr_id") = uniqueKey
-                drTest("adr_name") = name
-                drTest("adr_email") = email
-                drTest.EndEdit()
-                _dv.Table.Rows.Add(drTest)
+                Dim drAddress As DataRow = _dv.Table.NewRow()
+                drAddress.BeginEdit()
+                drAddress("adr_id") = uniqueKey
+                drAddress("adr_name") = name
+                drAddress("adr_email") = email
+                drAddress.EndEdit()
+                _dv.Table.Rows.Add(drAddress)
             End If
             ' The store is updated after every file, so files read before a failure stay saved.
             _dbExData.Update()
@@ -236,12 +236,12 @@ Public Class FormAddressBook
 
         If dlg.ShowDialog = DialogResult.OK Then
             Dim uniqueKey = Guid.NewGuid
-            Dim drTest As DataRow = _dv.Table.NewRow()
-            drTest("adr_id") = uniqueKey
-            drTest("adr_name") = dlg.Fn
-            drTest("adr_email") = dlg.Email
-            drTest.EndEdit()
-            _dv.Table.Rows.Add(drTest)
+            Dim drAddress As DataRow = _dv.Table.NewRow()
+            drAddress("adr_id") = uniqueKey
+            drAddress("adr_name") = dlg.Fn
+            drAddress("adr_email") = dlg.Email
+            drAddress.EndEdit()
+            _dv.Table.Rows.Add(drAddress)
             _dbExData.Update()
             setupListViewValue()
         End If
