@@ -179,7 +179,6 @@ Partial Public Class FormMain
     End Function
 
     Private Sub sendMessage_Thread()
-        Dim norm As Boolean = True
 
         ' Variables
         Dim dbex1 As AwDbExData
@@ -209,11 +208,11 @@ Partial Public Class FormMain
             messageCount = dv1.Count
 
             ' Execute Pop Before Smtp
-            If AppCommon.PopBeforSmtp = norm Then
+            If AppCommon.PopBeforSmtp Then
                 Dim ret As Boolean
                 ret = executePopBeforSmtp()
                 If ret = False Then
-                    If _showErrMsg = norm Then
+                    If _showErrMsg Then
                         Dim msg1 As String
                         msg1 = "Cannot connect to the POP server.    "
                         MessageBox.Show(msg1, "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -223,7 +222,7 @@ Partial Public Class FormMain
             End If
 
             If _smtp.Connect = False Then
-                If _showErrMsg = norm Then
+                If _showErrMsg Then
                     Dim msg1 As String
                     msg1 = "Cannot connect to the SMTP server.    "
                     MessageBox.Show(msg1, "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -288,7 +287,7 @@ Partial Public Class FormMain
                     dbex1.Update()
                 Else
                     dv1(0).CancelEdit()
-                    If _showErrMsg = norm Then
+                    If _showErrMsg Then
                         Dim msg1 As String
                         msg1 = "An error occurred.    "
                         MessageBox.Show(msg1, "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -313,7 +312,7 @@ Partial Public Class FormMain
             dbex1 = Nothing
             _smtp.Close()
             ' The POP connection is closed here only when POP-before-SMTP was used for this send.
-            If AppCommon.PopBeforSmtp = norm Then _pop.Close()
+            If AppCommon.PopBeforSmtp Then _pop.Close()
             GC.Collect()
             GC.WaitForPendingFinalizers()
         End Try
@@ -326,7 +325,6 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub receiveMessage_Thread()
-        Dim norm As Boolean = True
 
         ' Variables
         Dim sql1 As String
@@ -342,7 +340,7 @@ Partial Public Class FormMain
             setStatusBarText(statusMsg)
 
             If _pop.Connect = False Then
-                If _showErrMsg = norm Then
+                If _showErrMsg Then
                     Dim msg1 As String
                     msg1 = "Cannot connect to the POP server    "
                     MessageBox.Show(msg1, "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -420,7 +418,7 @@ Partial Public Class FormMain
                 data1 = _pop.ReceiveMessageBytes(messageNo0)
 
                 If data1 Is Nothing Then
-                    If _showErrMsg = norm Then
+                    If _showErrMsg Then
                         Dim msg1 As String
                         msg1 = "An error occurred.    "
                         MessageBox.Show(msg1, "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -462,7 +460,7 @@ Partial Public Class FormMain
             Next
 
         Catch
-            If _showErrMsg = norm Then
+            If _showErrMsg Then
                 MessageBox.Show("An error occurred.    ", "Confirmation", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         Finally
@@ -498,7 +496,6 @@ Partial Public Class FormMain
     ''' themselves, which lets batch moves save once.
     ''' </summary>
     Private Sub moveMessage(ByVal id As Guid, ByVal dstNode As TreeNode, ByVal update As Boolean)
-        Dim norm As Boolean = True
         Dim dr As DataRow
         Dim tnt As TreeNodeTag
         dr = AppCommon.DvMd1.Table.Rows.Find(id)
@@ -525,14 +522,14 @@ Partial Public Class FormMain
                 Exit Sub
             End If
             ' Only editable messages become sendable when moved to Send.
-            If CBool(dr("md1_permitedit")) = norm Then
+            If CBool(dr("md1_permitedit")) Then
                 dr("md1_permitsend") = True
             End If
         End If
 
         dr.EndEdit()
 
-        If update = norm Then
+        If update Then
             AppCommon.DbExDataMd1.Update()
             AppCommon.DbExDataMd2.Update()
         End If
@@ -544,7 +541,6 @@ Partial Public Class FormMain
     ''' added or file copied, so a refused copy leaves nothing behind.
     ''' </summary>
     Private Sub copyMessage(ByVal id As Guid, ByVal dstNode As TreeNode, ByVal update As Boolean)
-        Dim norm As Boolean = True
         Dim drMd1_src As DataRow = AppCommon.DvMd1.Table.Rows.Find(id)
         Dim drMd2_src As DataRow = AppCommon.DvMd2.Table.Rows.Find(id)
         Dim tnt As TreeNodeTag = CType(dstNode.Tag, TreeNodeTag)
@@ -576,7 +572,7 @@ Partial Public Class FormMain
                 drMd1_src.CancelEdit()
                 Exit Sub
             End If
-            If CBool(drMd1("md1_permitedit")) = norm Then
+            If CBool(drMd1("md1_permitedit")) Then
                 drMd1("md1_permitsend") = True
             End If
         End If
@@ -595,7 +591,7 @@ Partial Public Class FormMain
         AppCommon.DvMd1.Table.Rows.Add(drMd1)
         AppCommon.DvMd2.Table.Rows.Add(drMd2)
 
-        If update = norm Then
+        If update Then
             AppCommon.DbExDataMd1.Update()
             AppCommon.DbExDataMd2.Update()
         End If
@@ -608,10 +604,9 @@ Partial Public Class FormMain
     ''' the same order. Subfolders are handled before the folder itself.
     ''' </summary>
     Private Sub copyMessagesInNode(ByVal srcNode As TreeNode, ByVal dstNode As TreeNode, ByVal underLayer As Boolean, ByVal update As Boolean)
-        Dim norm As Boolean = True
         If srcNode Is Nothing Then Exit Sub
         If dstNode Is Nothing Then Exit Sub
-        If underLayer = norm AndAlso 0 < srcNode.Nodes.Count Then
+        If underLayer AndAlso 0 < srcNode.Nodes.Count Then
             Dim i1 As Integer
 
             For i1 = 0 To srcNode.Nodes.Count - 1
@@ -645,16 +640,15 @@ Partial Public Class FormMain
     ''' Trash. Returns False only when the user declines.
     ''' </summary>
     Private Function deleteMessage(ByVal id As Guid, ByVal confirmationMessage As Boolean, ByVal update As Boolean) As Boolean
-        Dim norm As Boolean = True
         Dim tn1 As TreeNode = getNode(treeView1.Nodes, AppSystemNodeId.Trash)
         Dim drMd1 As DataRow = AppCommon.DvMd1.Table.Rows.Find(id)
         Dim drMd2 As DataRow = AppCommon.DvMd2.Table.Rows.Find(id)
         Dim tn2 As TreeNode = getNode(treeView1.Nodes, CType(drMd1("md1_nodeid"), Guid))
 
-        If tn2 Is tn1 OrElse getNodeRelationEnabled(tn1, tn2) = norm Then
+        If tn2 Is tn1 OrElse getNodeRelationEnabled(tn1, tn2) Then
             'completely
 
-            If confirmationMessage = norm Then
+            If confirmationMessage Then
                 Dim dlgr1 As DialogResult
                 Dim msg1 As String
                 msg1 = "Mail messages are completely deleted. Are you all right?    "
@@ -666,7 +660,7 @@ Partial Public Class FormMain
             drMd1.Delete()
             drMd2.Delete()
 
-            If update = norm Then
+            If update Then
                 AppCommon.DbExDataMd1.Update()
                 AppCommon.DbExDataMd2.Update()
             End If
@@ -679,7 +673,7 @@ Partial Public Class FormMain
 
             drMd1("md1_nodeid") = AppSystemNodeId.Trash
 
-            If update = norm Then
+            If update Then
                 AppCommon.DbExDataMd1.Update()
             End If
 
@@ -689,10 +683,9 @@ Partial Public Class FormMain
     End Function
 
     Private Sub deleteMessagesInNode(ByVal tn As TreeNode, ByVal underLayer As Boolean, ByVal update As Boolean)
-        Dim norm As Boolean = True
         If tn Is Nothing Then Exit Sub
 
-        If underLayer = norm AndAlso 0 < tn.Nodes.Count Then
+        If underLayer AndAlso 0 < tn.Nodes.Count Then
             Dim i1 As Integer
             For i1 = 0 To tn.Nodes.Count - 1
                 deleteMessagesInNode(tn.Nodes(i1), True, update)
@@ -716,7 +709,7 @@ Partial Public Class FormMain
 
         Next
 
-        If update = norm Then
+        If update Then
             AppCommon.DbExDataMd1.Update()
             AppCommon.DbExDataMd2.Update()
         End If
@@ -728,19 +721,18 @@ Partial Public Class FormMain
     ''' is removed and skips the save.
     ''' </summary>
     Private Sub deleteSelectedMessage(ByVal confirmMessage As Boolean, ByVal update As Boolean)
-        Dim norm As Boolean = True
 
         If listViewMessage.SelectedIndices.Count = 0 Then Exit Sub
         Dim i1 As Integer
         For i1 = 0 To listViewMessage.SelectedItems.Count - 1
             Dim mlti As MessageListViewItemTag = CType(listViewMessage.SelectedItems(i1).Tag, MessageListViewItemTag)
             Dim confirmMessage1 As Boolean = False
-            If i1 = 0 AndAlso confirmMessage = norm Then confirmMessage1 = True
+            If i1 = 0 AndAlso confirmMessage Then confirmMessage1 = True
             Dim drt As Boolean = deleteMessage(mlti.MessageDataId, confirmMessage1, False)
             If drt = False Then Exit Sub
         Next
 
-        If update = norm Then
+        If update Then
             AppCommon.DbExDataMd1.Update()
             AppCommon.DbExDataMd2.Update()
         End If
@@ -752,7 +744,6 @@ Partial Public Class FormMain
     ''' item's current name and size.
     ''' </summary>
     Private Sub changeOpendSelectedMessage(ByVal opened As Boolean)
-        Dim norm As Boolean = True
         If listViewMessage.Items.Count = 0 Then
             Exit Sub
         End If
@@ -771,7 +762,7 @@ Partial Public Class FormMain
             messageDataRow("md1_opened") = opened
             mlwi.MessageOpend = opened
 
-            If mlwi.MessageOpend = norm Then
+            If mlwi.MessageOpend Then
                 lvi.Font = New System.Drawing.Font(CType(lvi.Font.Name, String), CType(lvi.Font.Size, Single), FontStyle.Regular)
             Else
                 lvi.Font = New System.Drawing.Font(CType(lvi.Font.Name, String), CType(lvi.Font.Size, Single), FontStyle.Bold)
@@ -872,14 +863,13 @@ Partial Public Class FormMain
     ''' its own EndElement, which returns control to the parent level.
     ''' </summary>
     Private Sub setupTreeView_Sub1(ByVal tnc As TreeNodeCollection, ByVal xtr As XmlTextReader)
-        Dim norm As Boolean = True
-        While xtr.Read = norm
+        While xtr.Read
 
             If xtr.NodeType = XmlNodeType.Element Then
                 Dim tn As New TreeNode
                 Dim tnt As New TreeNodeTag
 
-                If xtr.HasAttributes = norm Then
+                If xtr.HasAttributes Then
                     ' NodeId must be a Guid string and NodeExpanded must parse as a Boolean. Any
                     ' malformed value throws to the caller's Catch.
                     tnt.NodeId = New Guid(xtr.GetAttribute("NodeId"))
@@ -897,7 +887,7 @@ Partial Public Class FormMain
                 End If
 
                 ' Expanding after the children are added lets the node actually open.
-                If tnt.NodeExpanded = norm Then
+                If tnt.NodeExpanded Then
                     tn.Expand()
                 End If
 
