@@ -31,7 +31,7 @@ Partial Public Class FormMain
     ''' earlier one fails. The result is True only if no recorded step returned False.
     ''' </summary>
     Private Function createNewDataFile(ByVal fileName As String) As Boolean
-        Dim abc As New AwBoolCount
+        Dim stepResults As New AwBoolCount
 
         Dim dao1 As New AwDao
 
@@ -39,17 +39,17 @@ Partial Public Class FormMain
         Dim bl1 As Boolean
         bl1 = dao1.CreateDatabase(fileName)
         bl1 = dbd1.Open
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         Dim sql1 As String
         sql1 = "Create Table stmtbl (stm_name LongText,stm_dataver LongText)"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
 
         sql1 = "Create Table trvtbl (trv_xml LongText)"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         sql1 = "Create Table md1tbl "
         sql1 += "(md1_id Guid,"
@@ -74,7 +74,7 @@ Partial Public Class FormMain
         sql1 += "md1_nodeid Guid,"
         sql1 += "PRIMARY KEY (md1_id))"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         sql1 = "Create Table md2tbl "
         sql1 += "(md2_id Guid,"
@@ -85,12 +85,12 @@ Partial Public Class FormMain
         sql1 += "md2_cacheid LongText,"
         sql1 += "PRIMARY KEY (md2_id))"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
 
         sql1 = "Create Table uidtbl (uid_id LongText)"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
 
         sql1 = "Create Table adrtbl "
@@ -99,7 +99,7 @@ Partial Public Class FormMain
         sql1 += "adr_email LongText,"
         sql1 += "PRIMARY KEY (adr_id))"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         sql1 = "Create Table sgntbl "
         sql1 += "(sgn_id Guid,"
@@ -107,42 +107,42 @@ Partial Public Class FormMain
         sql1 += "sgn_body LongText,"
         sql1 += "PRIMARY KEY (sgn_id))"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
 
         ' getDataFileEnabled later compares these two values to accept the file.
         sql1 = "Insert Into stmtbl "
         sql1 += "Values ('" & Application.ProductName & "','" & AppValue.DataVersion & "')"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         ' trvtbl is given exactly one row, because setupTreeView reads the tree XML from it as a
         ' scalar.
         sql1 = "Insert Into trvtbl Values ('')"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
 
         ' Indexed on message id plus folder to speed lookups of a message within one folder.
         sql1 = "CREATE INDEX lst_index ON md1tbl "
         sql1 += "(md1_messageid, md1_nodeid)"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         sql1 = "CREATE INDEX lst_index ON uidtbl "
         sql1 += "(uid_id)"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         sql1 = "CREATE INDEX adr_index ON adrtbl "
         sql1 += "(adr_name, adr_email)"
         bl1 = dbd1.Execute(sql1, False)
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
         bl1 = dbd1.Close
-        abc.AddValue(bl1)
+        stepResults.AddValue(bl1)
 
-        If abc.FalseCount = 0 Then Return True
+        If stepResults.FalseCount = 0 Then Return True
         Return False
 
     End Function
