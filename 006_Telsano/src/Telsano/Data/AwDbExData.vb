@@ -684,7 +684,6 @@ Public Class AwDbExData
     '                Failed - Error
     ' Note         : This Function won't affect the data in _ds.
     Public Function GetSrcRowState(ByVal primaryKeyColsValue() As Object) As AwSrcRowState
-        Const isFound As Boolean = True
         Dim dRow, srcOldDRow, srcNewDRow, destNewDRow As DataRow
         Dim i As Integer
 
@@ -773,7 +772,7 @@ Public Class AwDbExData
 
         ' Only the editable non-key columns are compared. Changes made by other users to any other
         ' column are not detected.
-        If tempReader.Read = isFound Then
+        If tempReader.Read Then
 
             Try
                 For i = 0 To _editUnPkColsName.Length - 1
@@ -825,7 +824,6 @@ Public Class AwDbExData
     Public Function AddNewRow(ByVal colsName() As String, ByVal colsValue() As Object, _
         ByVal update As Boolean) As Boolean
 
-        Const isUpdate As Boolean = True
         Dim newDRow As DataRow
         Dim errMsg As String
 
@@ -849,7 +847,7 @@ Public Class AwDbExData
             _dv.Table.Rows.Add(newDRow)
 
             ' If update equal true, then update the data from _ds to src table.
-            If update = isUpdate Then
+            If update Then
                 ' When update is True, the result is that of the save. The row has already been
                 ' added locally either way.
                 Return UpdateAdded()
@@ -888,7 +886,6 @@ Public Class AwDbExData
     Public Function DeleteRow(ByVal primaryKeyColsValue() As Object, _
         ByVal update As Boolean) As AwDeleteRowResult
 
-        Const isUpdate As Boolean = True
         Dim dRow As DataRow
         Dim errMsg As String
 
@@ -911,8 +908,8 @@ Public Class AwDbExData
             Case AwSrcRowState.Unchanged
                 dRow.Delete()
 
-                If update = isUpdate Then
-                    If UpdateDeleted() = isUpdate Then
+                If update Then
+                    If UpdateDeleted() Then
                         Return AwDeleteRowResult.Succeeded
                     Else
                         Return AwDeleteRowResult.Failed
@@ -1038,7 +1035,6 @@ Public Class AwDbExData
     '                Failed - Refresh failed.
     '                SrcDeleted - Src Row is deleted.
     Public Function RefreshRow(ByVal primaryKeyColsValue() As Object) As AwRefreshRowResult
-        Const isUpdate As Boolean = True
         Dim dRow As DataRow
         Dim i As Integer
 
@@ -1089,7 +1085,7 @@ Public Class AwDbExData
 
         End Try
 
-        If tempReader.Read = isUpdate Then
+        If tempReader.Read Then
             Try
 
                 For i = 0 To _editUnPkColsName.Length - 1
@@ -1151,7 +1147,6 @@ Public Class AwDbExData
 
     Public Function GetRowIndex(ByVal primaryKeyColsValue() As Object) As Integer
 
-        Const truth As Boolean = True
         Dim i, j, findCount, findIndex As Integer
         Dim errMsg As String
 
@@ -1168,7 +1163,7 @@ Public Class AwDbExData
             For j = 0 To _pkColsName.Length - 1
                 ' Equals on boxed values needs matching types: an Integer 5 does not equal a Long
                 ' 5. Rows hidden by the view's filter are not searched, and -1 means not found.
-                If _dv(i)(_pkColsName(j)).Equals(primaryKeyColsValue(j)) = truth Then
+                If _dv(i)(_pkColsName(j)).Equals(primaryKeyColsValue(j)) Then
                     findCount += 1
                 End If
             Next

@@ -140,7 +140,6 @@ Public Class AwPop
 	''' <returns>成功された時 True、失敗された時 False を返します。</returns>
 	''' <remarks></remarks>
 	Public Function Connect() As Boolean
-		Const TRUE1 As Boolean = True
 
 		If (_server = "") Then Return False
 
@@ -150,7 +149,7 @@ Public Class AwPop
 		_tc.ReceiveBufferSize = 1024 * 1024	' デフォルト 8192
 
 		Try
-			If (_pop3s = TRUE1) Then
+			If (_pop3s) Then
 				_tc.Connect(_server, _port)
 				Dim ssl As New SslStream(_tc.GetStream(), False)
 				ssl.AuthenticateAsClient(_server)
@@ -170,13 +169,13 @@ Public Class AwPop
 		If (res.StartsWith("+OK") = False) Then rslt = False
 
 		' ユーザー認証
-		If (_apop = TRUE1) Then
+		If (_apop) Then
 			' APOP
 			Dim ptn     As String = "<.+?>"
 			Dim rgx     As New Regex(ptn)
 			Dim apopres As Match  = rgx.Match(res)
 
-			If (apopres.Success = TRUE1) Then
+			If (apopres.Success) Then
 				Dim challenge As String = apopres.Value
 				Dim result    As String = getApopResponse(challenge + Me._password)
 
@@ -211,8 +210,7 @@ Public Class AwPop
 	''' <returns>成功された時 True、失敗された時 False を返します。</returns>
 	''' <remarks></remarks>
 	Public Function Close() As Boolean
-		Const TRUE1 As Boolean = True
-		Dim rslt As Boolean = TRUE1
+		Dim rslt As Boolean = True
 
 		sendCommandText("QUIT" + CRLF)
 
@@ -254,14 +252,13 @@ Public Class AwPop
 	''' <returns>メールの総数を返します。失敗したら-1を返します。</returns>
 	''' <remarks></remarks>
 	Public Function GetMessageCount() As Integer
-		Const TRUE1     As Boolean = True
 		Dim rslt     As Integer = 0
 		Dim strArrary As String = ""
 
 		sendCommandText("STAT" + CRLF)
 		strArrary = receiveResponseText()
 
-		If (strArrary.StartsWith("+OK") = TRUE1) Then
+		If (strArrary.StartsWith("+OK")) Then
 			Dim vals As String() = strArrary.Split(" "c)
 			rslt = Integer.Parse(vals(1))
 		Else
@@ -277,14 +274,13 @@ Public Class AwPop
 	''' <returns>[通し番号],[受信量] をメールの数文だけ格納した配列を返します。</returns>
 	''' <remarks></remarks>
 	Public Function GetMessageList() As String()
-		Const TRUE1     As Boolean = True
 		Dim rslt     As String() = Nothing
 		Dim strArrary As String = ""
 
 		sendCommandText("LIST" + CRLF)
 		strArrary = receiveMessageTextToEnd(Encoding.ASCII)
 
-		If (strArrary.StartsWith("+OK") = TRUE1) Then
+		If (strArrary.StartsWith("+OK")) Then
 			Dim vals    As String() = strArrary.Replace(CRLF, vbCr).Split(Chr(13))
 			Dim valcnt  As Integer  = 0
 			Dim temp As String() = New String(vals.Length - 1) {}
@@ -314,14 +310,13 @@ Public Class AwPop
 	''' <returns>[通し番号],[ID] をメールの数文だけ格納した配列を返します。</returns>
 	''' <remarks></remarks>
 	Public Function GetMessageUniqueIdList() As String()
-		Const TRUE1     As Boolean = True
 		Dim rslt     As String() = Nothing
 		Dim strArrary As String = ""
 
 		sendCommandText("UIDL" + CRLF)
 		strArrary = receiveMessageTextToEnd(Encoding.ASCII)
 
-		If (strArrary.StartsWith("+OK") = TRUE1) Then
+		If (strArrary.StartsWith("+OK")) Then
 			Dim vals    As String() = strArrary.Replace(CRLF, vbCr).Split(Chr(13))
 			Dim valcnt  As Integer  = 0
 			Dim temp As String() = New String(vals.Length - 1) {}
@@ -363,14 +358,13 @@ Public Class AwPop
 	''' <returns>受信されたメール（の一部）</returns>
 	''' <remarks></remarks>
 	Public Function ReceiveMessageHeader(ByVal targetNum As Integer, ByVal enc As Encoding) As String
-		Const TRUE1    As Boolean = True
 		Dim rslt    As String = ""
 		Dim strText As String = ""
 
 		sendCommandText("TOP " + targetNum.ToString() + " 0" + CRLF)
 		strText = receiveMessageTextToEnd(enc)
 
-		If (strText.StartsWith("+OK") = TRUE1) Then
+		If (strText.StartsWith("+OK")) Then
 			Dim fst  As Integer = strText.IndexOf(CRLF)
 			Dim ed   As Integer
 			strText     = strText.Substring(fst + CRLF.Length)
@@ -401,14 +395,13 @@ Public Class AwPop
 	''' <returns>受信されたメール</returns>
 	''' <remarks></remarks>
 	Public Function ReceiveMessage(ByVal targetNum As Integer, ByVal enc As Encoding) As String
-		Const TRUE1    As Boolean = True
 		Dim rslt    As String = ""
 		Dim strText As String = ""
 
 		sendCommandText("RETR " + targetNum.ToString() + CRLF)
 		strText = receiveMessageTextToEnd(enc)
 
-		If (strText.StartsWith("+OK") = TRUE1) Then
+		If (strText.StartsWith("+OK")) Then
 			Dim fst  As Integer = strText.IndexOf(CRLF)
 			Dim ed   As Integer
 			strText     = strText.Substring(fst + CRLF.Length)
@@ -428,7 +421,6 @@ Public Class AwPop
 	''' <returns>受信されたメール</returns>
 	''' <remarks></remarks>
 	Public Function ReceiveMessageBytes(ByVal targetNum As Integer) As Byte()
-		Const TRUE1    As Boolean = True
 		Dim rslt    As Byte() = Nothing
 		Dim bytes() As Byte   = Nothing
 
@@ -445,11 +437,11 @@ Public Class AwPop
 			End If
 		Next
 
-		If (strText.StartsWith("+OK") = TRUE1) Then
+		If (strText.StartsWith("+OK")) Then
 			Dim len As Integer = strText.Length
-			Dim bed As Integer = bytes.Length - len - 5
-			rslt = New Byte(bed - 1){}
-			Array.Copy(bytes, len, rslt, 0, bed)
+			Dim bodyLength As Integer = bytes.Length - len - 5
+			rslt = New Byte(bodyLength - 1){}
+			Array.Copy(bytes, len, rslt, 0, bodyLength)
 		End If
 
 		Return rslt
@@ -477,8 +469,7 @@ Public Class AwPop
 	''' <returns>送信された時はTrue、失敗した時はFalseを返します。</returns>
 	''' <remarks></remarks>
 	Private Function sendCommandText(ByVal command As String) As Boolean
-		Const TRUE1 As Boolean = True
-		Dim rslt As Boolean = TRUE1
+		Dim rslt As Boolean = True
 
 		If (_stream Is  Nothing) Then Return False
 
