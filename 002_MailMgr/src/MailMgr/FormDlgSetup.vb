@@ -30,7 +30,7 @@ Public Class FormDlgSetup
     End Sub
 
     Private Sub setupControlStateLanguage()
-        Dim sampleIni As New AwIni
+        Dim ini As New AwIni
 
         ' Index 0 ("Default") forces us-ascii and 7bit. The last item ("Others") makes both fields
         ' editable. Any other item uses its own text as the charset.
@@ -45,7 +45,7 @@ Public Class FormDlgSetup
 
             ' Charsetの初期化
             If Me.textCharset.Text = "" Then
-                Me.textCharset.Text = sampleIni.GetValue(Application.ProductName, "Charset", "us-ascii")
+                Me.textCharset.Text = ini.GetValue(Application.ProductName, "Charset", "us-ascii")
             End If
 
             ' ContentTransferEncodingの初期化
@@ -53,7 +53,7 @@ Public Class FormDlgSetup
                 ' A stored index that is not numeric or is outside 0..3 falls back to 7bit.
                 Try
                     Me.comboContentTransferEncoding.SelectedIndex = _
-                    Integer.Parse(sampleIni.GetValue(Application.ProductName, "ContentTransferEncodingIndex", "0"))
+                    Integer.Parse(ini.GetValue(Application.ProductName, "ContentTransferEncodingIndex", "0"))
                 Catch
                     Me.comboContentTransferEncoding.SelectedIndex = 0
                 End Try
@@ -108,21 +108,21 @@ Public Class FormDlgSetup
     End Sub
 
     Private Sub FormDlgSetup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim sampleIni As New AwIni
+        Dim ini As New AwIni
 
         ' [Basic Settings] - [User]
-        Me.textFromName.Text = sampleIni.GetValue(Application.ProductName, "FromName", "")
-        Me.textFromAddress.Text = sampleIni.GetValue(Application.ProductName, "FromAddress", "")
+        Me.textFromName.Text = ini.GetValue(Application.ProductName, "FromName", "")
+        Me.textFromAddress.Text = ini.GetValue(Application.ProductName, "FromAddress", "")
         ' [Basic Settings] - [Server]
-        Me.textPopServer.Text = sampleIni.GetValue(Application.ProductName, "PopServer", "")
-        Me.textSmtpServer.Text = sampleIni.GetValue(Application.ProductName, "SmtpServer", "")
-        Me.textPopUserId.Text = sampleIni.GetValue(Application.ProductName, "PopUserId", "")
+        Me.textPopServer.Text = ini.GetValue(Application.ProductName, "PopServer", "")
+        Me.textSmtpServer.Text = ini.GetValue(Application.ProductName, "SmtpServer", "")
+        Me.textPopUserId.Text = ini.GetValue(Application.ProductName, "PopUserId", "")
 
         Dim tempString As String = ""
         Dim encryptedCommonData() As Byte
         Dim decryptedCommonData() As Byte
 
-        Dim cryptogramString As String = sampleIni.GetValue(Application.ProductName, "PopPassword", "")
+        Dim cryptogramString As String = ini.GetValue(Application.ProductName, "PopPassword", "")
 
         ' Any failure here leaves the password field empty instead of stopping the load, for
         ' example bad Base64 or a failed decryption.
@@ -138,7 +138,7 @@ Public Class FormDlgSetup
 
         ' [Basic Settings] - [Connection Method]
         Try
-            Me.radioConnectDialup.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "ConnectDialup", "False"))
+            Me.radioConnectDialup.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "ConnectDialup", "False"))
             Me.radioConnectLan.Checked = Not Me.radioConnectDialup.Checked
         Catch
         End Try
@@ -149,25 +149,25 @@ Public Class FormDlgSetup
             Me.comboConnectEntry.Items.AddRange(entryNames)
             ' A saved name that is no longer in the phonebook leaves the combo unselected.
             Me.comboConnectEntry.SelectedIndex = _
-            Me.comboConnectEntry.Items.IndexOf(sampleIni.GetValue(Application.ProductName, "ConnectEntryName", ""))
+            Me.comboConnectEntry.Items.IndexOf(ini.GetValue(Application.ProductName, "ConnectEntryName", ""))
         End If
 
         ' [Send] - [Authentication Method]
         Try
             ' All six checkboxes share one Try. A value that fails to parse skips the rest.
-            Me.checkPopBeforeSmtp.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "PopBeforSmtp", "False"))
-            Me.checkSmtpAuth.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuth", "False"))
-            Me.checkSmtpAuthCramMd5.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuthCramMd5", "False"))
-            Me.checkSmtpAuthLogin.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuthLogin", "False"))
-            Me.checkSmtpAuthPlain.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpAuthPlain", "False"))
-            Me.checkSmtpUser.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "SmtpUser", "False"))
+            Me.checkPopBeforeSmtp.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "PopBeforSmtp", "False"))
+            Me.checkSmtpAuth.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "SmtpAuth", "False"))
+            Me.checkSmtpAuthCramMd5.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "SmtpAuthCramMd5", "False"))
+            Me.checkSmtpAuthLogin.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "SmtpAuthLogin", "False"))
+            Me.checkSmtpAuthPlain.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "SmtpAuthPlain", "False"))
+            Me.checkSmtpUser.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "SmtpUser", "False"))
         Catch
         End Try
-        Me.textSmtpUserId.Text = sampleIni.GetValue(Application.ProductName, "SmtpUserId", "")
+        Me.textSmtpUserId.Text = ini.GetValue(Application.ProductName, "SmtpUserId", "")
 
         ' The SMTP password is stored like the POP one, and any failure also leaves it empty.
         tempString = ""
-        cryptogramString = sampleIni.GetValue(Application.ProductName, "SmtpPassword", "")
+        cryptogramString = ini.GetValue(Application.ProductName, "SmtpPassword", "")
         Try
             encryptedCommonData = Convert.FromBase64String(cryptogramString)
             decryptedCommonData = AwCryptogram.Decrypt(encryptedCommonData, AppCommon.CryptogramKey)
@@ -179,23 +179,23 @@ Public Class FormDlgSetup
 
         ' [Receive] - [Authentication Method]
         Try
-            Me.checkApop.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "Apop", "False"))
+            Me.checkApop.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "Apop", "False"))
         Catch
         End Try
 
         ' [Receive] - [Automatic Receiving]
         Try
             ' One Try for the group. A bad value, or an interval outside 1..60, skips the rest.
-            Me.checkAutoReceive.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceive", "False"))
-            Me.numericAutoReceiveInterval.Value = Decimal.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceiveInterval", "10"))
-            Me.checkAutoReceiveDialog.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceiveDialog", "False"))
-            Me.checkAutoReceiveSound.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "AutoReceiveSound", "False"))
+            Me.checkAutoReceive.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "AutoReceive", "False"))
+            Me.numericAutoReceiveInterval.Value = Decimal.Parse(ini.GetValue(Application.ProductName, "AutoReceiveInterval", "10"))
+            Me.checkAutoReceiveDialog.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "AutoReceiveDialog", "False"))
+            Me.checkAutoReceiveSound.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "AutoReceiveSound", "False"))
         Catch
         End Try
 
         ' A value that does not parse leaves the checkbox in its designer state, unchecked.
         Try
-            Me.checkLeaveMessage.Checked = Boolean.Parse(sampleIni.GetValue(Application.ProductName, "LeaveMessage", "False"))
+            Me.checkLeaveMessage.Checked = Boolean.Parse(ini.GetValue(Application.ProductName, "LeaveMessage", "False"))
         Catch
         End Try
 
@@ -221,7 +221,7 @@ Public Class FormDlgSetup
             ' Only the index is stored, so the item order above fixes the meaning of saved values.
             ' A non-numeric or out-of-range value leaves the combo unselected.
             Me.comboLanguage.SelectedIndex = _
-            Integer.Parse(sampleIni.GetValue(Application.ProductName, "LanguageIndex", "0"))
+            Integer.Parse(ini.GetValue(Application.ProductName, "LanguageIndex", "0"))
         Catch
         End Try
         ' This runs after the combo lists are filled, so the charset fields are set even when the
@@ -246,18 +246,18 @@ Public Class FormDlgSetup
             ' All three combos share one Try. If the first value fails to parse or is out of
             ' range, the other two are skipped and stay unselected at -1.
             Me.comboFieldEncoding.SelectedIndex = _
-            Integer.Parse(sampleIni.GetValue(Application.ProductName, "FieldEncodingIndex", "0"))
+            Integer.Parse(ini.GetValue(Application.ProductName, "FieldEncodingIndex", "0"))
             Me.comboParameterEncoding.SelectedIndex = _
-            Integer.Parse(sampleIni.GetValue(Application.ProductName, "ParameterEncodingIndex", "0"))
+            Integer.Parse(ini.GetValue(Application.ProductName, "ParameterEncodingIndex", "0"))
             Me.comboAttachmentEncoding.SelectedIndex = _
-            Integer.Parse(sampleIni.GetValue(Application.ProductName, "AttachmentEncodingIndex", "0"))
+            Integer.Parse(ini.GetValue(Application.ProductName, "AttachmentEncodingIndex", "0"))
         Catch
         End Try
 
         ' [Mail Creation] - [Adjustment]
         Try
             ' A value that does not parse or is outside the designer range of 10 to 255 keeps 70.
-            Me.numericAdjustLen.Value = Integer.Parse(sampleIni.GetValue(Application.ProductName, "AdjustLen", AppCommon.ADJUST_DEFAULT_LEN.ToString()))
+            Me.numericAdjustLen.Value = Integer.Parse(ini.GetValue(Application.ProductName, "AdjustLen", AppCommon.ADJUST_DEFAULT_LEN.ToString()))
         Catch
         End Try
 
@@ -271,7 +271,7 @@ Public Class FormDlgSetup
         Me.textSignatureBody.DataBindings.Add("Text", AppCommon.DvSgn, "sgn_body")
         Try
             Me.comboSignatureName.SelectedIndex = _
-            Integer.Parse(sampleIni.GetValue(Application.ProductName, "SgnIndex", "0"))
+            Integer.Parse(ini.GetValue(Application.ProductName, "SgnIndex", "0"))
         Catch
         End Try
         Me.setupControlStateSignature()
@@ -281,7 +281,7 @@ Public Class FormDlgSetup
     End Sub
 
     Private Sub FormDlgSetup_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        Dim sampleIni As New AwIni
+        Dim ini As New AwIni
         Dim cryptogramString As String
 
         ' Only OK stores values. Cancel closes without touching AppCommon or the settings file.
@@ -289,8 +289,8 @@ Public Class FormDlgSetup
             ' [Basic Settings] - [User]
             AppCommon.FromName = Me.textFromName.Text
             AppCommon.FromAddress = Me.textFromAddress.Text
-            sampleIni.WriteValue(Application.ProductName, "FromName", AppCommon.FromName)
-            sampleIni.WriteValue(Application.ProductName, "FromAddress", AppCommon.FromAddress)
+            ini.WriteValue(Application.ProductName, "FromName", AppCommon.FromName)
+            ini.WriteValue(Application.ProductName, "FromAddress", AppCommon.FromAddress)
             ' [Basic Settings] - [Server]
             AppCommon.PopServer = Me.textPopServer.Text
             AppCommon.SmtpServer = Me.textSmtpServer.Text
@@ -298,9 +298,9 @@ Public Class FormDlgSetup
             ' AppCommon keeps the plain password. Only the file copy is encrypted and Base64
             ' encoded.
             AppCommon.PopPassword = Me.textPopPassword.Text
-            sampleIni.WriteValue(Application.ProductName, "PopServer", AppCommon.PopServer)
-            sampleIni.WriteValue(Application.ProductName, "SmtpServer", AppCommon.SmtpServer)
-            sampleIni.WriteValue(Application.ProductName, "PopUserId", AppCommon.PopUserId)
+            ini.WriteValue(Application.ProductName, "PopServer", AppCommon.PopServer)
+            ini.WriteValue(Application.ProductName, "SmtpServer", AppCommon.SmtpServer)
+            ini.WriteValue(Application.ProductName, "PopUserId", AppCommon.PopUserId)
 
             Dim decryptedCommonData() As Byte
             Dim encryptedCommonData() As Byte
@@ -308,12 +308,12 @@ Public Class FormDlgSetup
             encryptedCommonData = AwCryptogram.Encrypt(decryptedCommonData, AppCommon.CryptogramKey)
             cryptogramString = Convert.ToBase64String(encryptedCommonData)
 
-            sampleIni.WriteValue(Application.ProductName, "PopPassword", cryptogramString)
+            ini.WriteValue(Application.ProductName, "PopPassword", cryptogramString)
             ' [Basic Settings] - [Connection Method]
             AppCommon.ConnectDialup = Me.radioConnectDialup.Checked
             AppCommon.ConnectEntryName = Me.comboConnectEntry.Text
-            sampleIni.WriteValue(Application.ProductName, "ConnectDialup", AppCommon.ConnectDialup.ToString())
-            sampleIni.WriteValue(Application.ProductName, "ConnectEntryName", AppCommon.ConnectEntryName)
+            ini.WriteValue(Application.ProductName, "ConnectDialup", AppCommon.ConnectDialup.ToString())
+            ini.WriteValue(Application.ProductName, "ConnectEntryName", AppCommon.ConnectEntryName)
 
             ' [Send] - [Authentication Method]
             AppCommon.PopBeforSmtp = Me.checkPopBeforeSmtp.Checked
@@ -324,59 +324,59 @@ Public Class FormDlgSetup
             AppCommon.SmtpUser = Me.checkSmtpUser.Checked
             AppCommon.SmtpUserId = Me.textSmtpUserId.Text
             AppCommon.SmtpPassword = Me.textSmtpPassword.Text
-            sampleIni.WriteValue(Application.ProductName, "PopBeforSmtp", AppCommon.PopBeforSmtp.ToString())
-            sampleIni.WriteValue(Application.ProductName, "SmtpAuth", AppCommon.SmtpAuth.ToString())
-            sampleIni.WriteValue(Application.ProductName, "SmtpAuthCramMd5", AppCommon.SmtpAuthCramMd5.ToString())
-            sampleIni.WriteValue(Application.ProductName, "SmtpAuthLogin", AppCommon.SmtpAuthLogin.ToString())
-            sampleIni.WriteValue(Application.ProductName, "SmtpAuthPlain", AppCommon.SmtpAuthPlain.ToString())
-            sampleIni.WriteValue(Application.ProductName, "SmtpUser", AppCommon.SmtpUser.ToString())
-            sampleIni.WriteValue(Application.ProductName, "SmtpUserId", AppCommon.SmtpUserId)
+            ini.WriteValue(Application.ProductName, "PopBeforSmtp", AppCommon.PopBeforSmtp.ToString())
+            ini.WriteValue(Application.ProductName, "SmtpAuth", AppCommon.SmtpAuth.ToString())
+            ini.WriteValue(Application.ProductName, "SmtpAuthCramMd5", AppCommon.SmtpAuthCramMd5.ToString())
+            ini.WriteValue(Application.ProductName, "SmtpAuthLogin", AppCommon.SmtpAuthLogin.ToString())
+            ini.WriteValue(Application.ProductName, "SmtpAuthPlain", AppCommon.SmtpAuthPlain.ToString())
+            ini.WriteValue(Application.ProductName, "SmtpUser", AppCommon.SmtpUser.ToString())
+            ini.WriteValue(Application.ProductName, "SmtpUserId", AppCommon.SmtpUserId)
 
             ' The SMTP password is encrypted and Base64 encoded like the POP one.
             decryptedCommonData = Encoding.Unicode.GetBytes(AppCommon.SmtpPassword)
             encryptedCommonData = AwCryptogram.Encrypt(decryptedCommonData, AppCommon.CryptogramKey)
             cryptogramString = Convert.ToBase64String(encryptedCommonData)
 
-            sampleIni.WriteValue(Application.ProductName, "SmtpPassword", cryptogramString)
+            ini.WriteValue(Application.ProductName, "SmtpPassword", cryptogramString)
             ' [Receive] - [Authentication Method]
             AppCommon.Apop = Me.checkApop.Checked
-            sampleIni.WriteValue(Application.ProductName, "Apop", AppCommon.Apop.ToString())
+            ini.WriteValue(Application.ProductName, "Apop", AppCommon.Apop.ToString())
             ' [Receive] - [Automatic Receiving]
             AppCommon.AutoReceive = Me.checkAutoReceive.Checked
             AppCommon.AutoReceiveInterval = CInt(Me.numericAutoReceiveInterval.Value)
             AppCommon.AutoReceiveDialog = Me.checkAutoReceiveDialog.Checked
             AppCommon.AutoReceiveSound = Me.checkAutoReceiveSound.Checked
-            sampleIni.WriteValue(Application.ProductName, "AutoReceive", AppCommon.AutoReceive.ToString())
-            sampleIni.WriteValue(Application.ProductName, "AutoReceiveInterval", AppCommon.AutoReceiveInterval.ToString())
-            sampleIni.WriteValue(Application.ProductName, "AutoReceiveDialog", AppCommon.AutoReceiveDialog.ToString())
-            sampleIni.WriteValue(Application.ProductName, "AutoReceiveSound", AppCommon.AutoReceiveSound.ToString())
+            ini.WriteValue(Application.ProductName, "AutoReceive", AppCommon.AutoReceive.ToString())
+            ini.WriteValue(Application.ProductName, "AutoReceiveInterval", AppCommon.AutoReceiveInterval.ToString())
+            ini.WriteValue(Application.ProductName, "AutoReceiveDialog", AppCommon.AutoReceiveDialog.ToString())
+            ini.WriteValue(Application.ProductName, "AutoReceiveSound", AppCommon.AutoReceiveSound.ToString())
             ' [Receive] - [Others]
             AppCommon.LeaveMessage = Me.checkLeaveMessage.Checked
-            sampleIni.WriteValue(Application.ProductName, "LeaveMessage", AppCommon.LeaveMessage.ToString())
+            ini.WriteValue(Application.ProductName, "LeaveMessage", AppCommon.LeaveMessage.ToString())
 
             ' [Mail Creation] - [Language]
             AppCommon.LanguageIndex = Me.comboLanguage.SelectedIndex
             AppCommon.Charset = Me.textCharset.Text
             AppCommon.ContentTransferEncodingIndex = Me.comboContentTransferEncoding.SelectedIndex
-            sampleIni.WriteValue(Application.ProductName, "LanguageIndex", AppCommon.LanguageIndex.ToString())
-            sampleIni.WriteValue(Application.ProductName, "Charset", AppCommon.Charset)
-            sampleIni.WriteValue(Application.ProductName, "ContentTransferEncodingIndex", AppCommon.ContentTransferEncodingIndex.ToString())
+            ini.WriteValue(Application.ProductName, "LanguageIndex", AppCommon.LanguageIndex.ToString())
+            ini.WriteValue(Application.ProductName, "Charset", AppCommon.Charset)
+            ini.WriteValue(Application.ProductName, "ContentTransferEncodingIndex", AppCommon.ContentTransferEncodingIndex.ToString())
             AppCommon.SetupCurrentEncoding()
 
             ' [Mail Creation] - [Encoding Method]
             AppCommon.FieldEncodingIndex = Me.comboFieldEncoding.SelectedIndex
             AppCommon.ParameterEncodingIndex = Me.comboParameterEncoding.SelectedIndex
             AppCommon.AttachmentEncodingIndex = Me.comboAttachmentEncoding.SelectedIndex
-            sampleIni.WriteValue(Application.ProductName, "FieldEncodingIndex", AppCommon.FieldEncodingIndex.ToString())
-            sampleIni.WriteValue(Application.ProductName, "ParameterEncodingIndex", AppCommon.ParameterEncodingIndex.ToString())
-            sampleIni.WriteValue(Application.ProductName, "AttachmentEncodingIndex", AppCommon.AttachmentEncodingIndex.ToString())
+            ini.WriteValue(Application.ProductName, "FieldEncodingIndex", AppCommon.FieldEncodingIndex.ToString())
+            ini.WriteValue(Application.ProductName, "ParameterEncodingIndex", AppCommon.ParameterEncodingIndex.ToString())
+            ini.WriteValue(Application.ProductName, "AttachmentEncodingIndex", AppCommon.AttachmentEncodingIndex.ToString())
             AppCommon.SetupFieldEncoding()
             AppCommon.SetupParameterEncoding()
             AppCommon.SetupAttachmentEncoding()
 
             ' [Mail Creation] - [Adjustment]
             AppCommon.AdjustLen = CInt(Me.numericAdjustLen.Value)
-            sampleIni.WriteValue(Application.ProductName, "AdjustLen", AppCommon.AdjustLen.ToString())
+            ini.WriteValue(Application.ProductName, "AdjustLen", AppCommon.AdjustLen.ToString())
 
             ' [Signature]
             ' With no signature selected the index is stored as 0.
@@ -384,7 +384,7 @@ Public Class FormDlgSetup
             If AppCommon.SgnIndex < 0 Then
                 AppCommon.SgnIndex = 0
             End If
-            sampleIni.WriteValue(Application.ProductName, "SgnIndex", AppCommon.SgnIndex.ToString())
+            ini.WriteValue(Application.ProductName, "SgnIndex", AppCommon.SgnIndex.ToString())
             ' The pending edit of the current row is committed before the table is saved to the
             ' data file.
             Me._bmb.EndCurrentEdit()
