@@ -46,7 +46,7 @@ Public Class AwSplash
         ' which is one second at 100 ns per tick. It polls every 10 ms.
         Do
             Threading.Thread.Sleep(10)
-        Loop Until _requestedToEnd AndAlso 10000000 < Date.Now.Ticks - s1
+        Loop Until _requestedToEnd AndAlso TimeSpan.TicksPerSecond < Date.Now.Ticks - s1
         _splashScreen.Hide()
         _splashScreen.Close()
     End Sub

@@ -27,13 +27,12 @@ Namespace Telsano.Utility
 
             Const REQUESTED_TO_END As Boolean = True
 
-            ' 10,000,000 ticks of 100 ns each make one second.
-            Const MINIMUM_FOLLOW As Long = 10000000
-            Dim mustEnd As Long
+            Const MINIMUM_FOLLOW As Long = TimeSpan.TicksPerSecond
+            Dim shownAt As Long
 
             _splashScreen.Show()
             _splashScreen.Update()
-            mustEnd = System.DateTime.Now.Ticks
+            shownAt = System.DateTime.Now.Ticks
 
 
             Do
@@ -43,7 +42,7 @@ Namespace Telsano.Utility
                 ' Ending needs both EndSplash and more than one second since showing, so an early
                 ' EndSplash still waits out the second.
                 If _requestedToEnd = REQUESTED_TO_END _
-                        AndAlso MINIMUM_FOLLOW < (System.DateTime.Now.Ticks - mustEnd) Then
+                        AndAlso MINIMUM_FOLLOW < (System.DateTime.Now.Ticks - shownAt) Then
 
                     Exit Do
                 End If
