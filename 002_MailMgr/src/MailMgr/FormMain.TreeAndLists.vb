@@ -549,7 +549,7 @@ Partial Public Class FormMain
         )
 
         Dim lvi As New ListViewItem()
-        Dim const_msa As New AppPartMessageListViewItemTag()
+        Dim tag As New AppPartMessageListViewItemTag()
 
         Try
             ' The icon is taken from an empty file with the same extension in the workspace, so no
@@ -564,12 +564,12 @@ Partial Public Class FormMain
 
         End Try
 
-        const_msa.Type = type
-        const_msa.FileName = fileName
-        const_msa.Encoding = enc
-        const_msa.CacheId = cacheId
-        lvi.Text = Path.GetFileNameWithoutExtension(const_msa.FileName)
-        lvi.Tag = const_msa
+        tag.Type = type
+        tag.FileName = fileName
+        tag.Encoding = enc
+        tag.CacheId = cacheId
+        lvi.Text = Path.GetFileNameWithoutExtension(tag.FileName)
+        lvi.Tag = tag
         ' Uses the last image in the list. If adding the icon failed above, this is the previous
         ' attachment's icon, or -1 (no image) when the list is empty.
         lvi.ImageIndex = imageListPartMessage.Images.Count - 1

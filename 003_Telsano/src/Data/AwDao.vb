@@ -25,13 +25,13 @@ Public Class AwDao
 
         wsp = engine.Workspaces(0)
         Try
-            Dim uniCode As String = ""
+            Dim locale As String = ""
             ' This string is passed as the locale argument of CreateDatabase, which sets the
             ' collating order of the new file.
-            uniCode = ";LANGID=0x0409;CP=1252;COUNTRY=0"
+            locale = ";LANGID=0x0409;CP=1252;COUNTRY=0"
 
             ' dbEncrypt makes Jet encrypt the new file.
-            wsp.CreateDatabase(fileName, uniCode, DAO.DatabaseTypeEnum.dbEncrypt)
+            wsp.CreateDatabase(fileName, locale, DAO.DatabaseTypeEnum.dbEncrypt)
         Catch
             bResult = False
         Finally

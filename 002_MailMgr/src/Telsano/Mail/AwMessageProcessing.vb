@@ -1491,7 +1491,7 @@ Namespace Telsano.Mail
             Dim lLineLen As Integer = 76
 
             Dim sTmp1 As String = ""
-            Dim sbultra As New StringBuilder(1048576)
+            Dim sb As New StringBuilder(1048576)
 
             Dim lEachLineLen As Integer
 
@@ -1505,14 +1505,14 @@ Namespace Telsano.Mail
                 lEachLineLen = lLineLen
                 If (sTmp1.Length - lCntLoop < lLineLen) Then
                     lEachLineLen = sTmp1.Length - lCntLoop
-                    sbultra.Append(sTmp1.Substring(lCntLoop, lEachLineLen))
+                    sb.Append(sTmp1.Substring(lCntLoop, lEachLineLen))
                 Else
-                    sbultra.Append(sTmp1.Substring(lCntLoop, lEachLineLen) & CRLF)
+                    sb.Append(sTmp1.Substring(lCntLoop, lEachLineLen) & CRLF)
                 End If
 
             Next
 
-            Return sbultra.ToString()
+            Return sb.ToString()
 
         End Function
 

@@ -18,11 +18,11 @@ namespace Telsano.Data
 
             try
             {
-                string currency = "";
-                currency = ";LANGID=0x0409;CP=1252;COUNTRY=0";
+                string locale = "";
+                locale = ";LANGID=0x0409;CP=1252;COUNTRY=0";
 
                 // Accesのマスタを生成
-                workspace.CreateDatabase(fileName, currency, DAO.DatabaseTypeEnum.dbEncrypt);
+                workspace.CreateDatabase(fileName, locale, DAO.DatabaseTypeEnum.dbEncrypt);
             }
             catch
             {

@@ -88,7 +88,7 @@ namespace Telsano.IO
 		/// <remarks>同名ファイルがある場合は上書き保存する。</remarks>
 		public static bool WriteText(string path, Encoding enc, string text)
 		{
-			bool htest = true;
+			bool success = true;
 
 			StreamWriter str = new StreamWriter(path, false, enc);
 			try
@@ -98,7 +98,7 @@ namespace Telsano.IO
 			}
 			catch
 			{
-				htest = false;
+				success = false;
 			}
 
 			str = null;
@@ -107,7 +107,7 @@ namespace Telsano.IO
 			GC.Collect();
 			GC.WaitForPendingFinalizers();
 
-			return htest;
+			return success;
 		}
 
 		/// <summary>ファイルをバイナリデータとして書き込む</summary>
@@ -117,7 +117,7 @@ namespace Telsano.IO
 		/// <remarks>同名ファイルがある場合は上書き保存する。</remarks>
 		public static bool WriteBytes(string path, byte[] bytes)
 		{
-			bool htest = true;
+			bool success = true;
 
 			FileStream fio;
 			try
@@ -136,7 +136,7 @@ namespace Telsano.IO
 			}
 			catch
 			{
-				htest = false;
+				success = false;
 			}
 
 			fio = null;
@@ -145,7 +145,7 @@ namespace Telsano.IO
 			GC.Collect();
 			GC.WaitForPendingFinalizers();
 
-			return htest;
+			return success;
 		}
 
 		/// <summary>ファイルを移動</summary>
@@ -160,21 +160,21 @@ namespace Telsano.IO
 				return false;
 			}
 
-			bool htest = true;
+			bool success = true;
 			try
 			{
 				File.Move(srcPath, dstPath);
 			}
 			catch
 			{
-				htest = false;
+				success = false;
 			}
 
 			// ガベージコレクト
 			GC.Collect();
 			GC.WaitForPendingFinalizers();
 
-			return htest;
+			return success;
 		}
 
 		/// <summary>ファイルをコピー</summary>
@@ -188,21 +188,21 @@ namespace Telsano.IO
 				return false;
 			}
 
-			bool htest = true;
+			bool success = true;
 			try
 			{
 				File.Copy(srcPath, dstPath, true);
 			}
 			catch
 			{
-				htest = false;
+				success = false;
 			}
 
 			// ガベージコレクト
 			GC.Collect();
 			GC.WaitForPendingFinalizers();
 
-			return htest;
+			return success;
 		}
 
 		/// <summary>ファイルを削除</summary>
@@ -215,21 +215,21 @@ namespace Telsano.IO
 				return false;
 			}
 
-			bool htest = true;
+			bool success = true;
 			try
 			{
 				File.Delete(path);
 			}
 			catch
 			{
-				htest = false;
+				success = false;
 			}
 
 			// ガベージコレクト
 			GC.Collect();
 			GC.WaitForPendingFinalizers();
 
-			return htest;
+			return success;
 		}
 
 		/// <summary>ファイルの最終更新日時を返す</summary>
