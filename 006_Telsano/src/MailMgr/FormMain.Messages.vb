@@ -763,9 +763,9 @@ Partial Public Class FormMain
             mlwi.MessageOpend = opened
 
             If mlwi.MessageOpend Then
-                lvi.Font = New System.Drawing.Font(CType(lvi.Font.Name, String), CType(lvi.Font.Size, Single), FontStyle.Regular)
+                lvi.Font = New System.Drawing.Font(lvi.Font.Name, lvi.Font.Size, FontStyle.Regular)
             Else
-                lvi.Font = New System.Drawing.Font(CType(lvi.Font.Name, String), CType(lvi.Font.Size, Single), FontStyle.Bold)
+                lvi.Font = New System.Drawing.Font(lvi.Font.Name, lvi.Font.Size, FontStyle.Bold)
             End If
 
         Next

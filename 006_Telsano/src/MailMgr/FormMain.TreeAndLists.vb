@@ -284,12 +284,12 @@ Namespace MailMgr
                 Select Case nodeTag.NodeName
                     ' A tab and a digit in front of the text order the system folders as Root,
                     ' Receive, Send, Sent, Draft, Trash. User folders sort by their text alone.
-                    Case "Root" : str = Chr(9) & "0"
-                    Case "Receive" : str = Chr(9) & "1"
-                    Case "Send" : str = Chr(9) & "2"
-                    Case "Sent" : str = Chr(9) & "3"
-                    Case "Draft" : str = Chr(9) & "4"
-                    Case "Trash" : str = Chr(9) & "5"
+                    Case "Root" : str = ControlChars.Tab & "0"
+                    Case "Receive" : str = ControlChars.Tab & "1"
+                    Case "Send" : str = ControlChars.Tab & "2"
+                    Case "Sent" : str = ControlChars.Tab & "3"
+                    Case "Draft" : str = ControlChars.Tab & "4"
+                    Case "Trash" : str = ControlChars.Tab & "5"
                 End Select
                 orderStr(i) = str & nodeTag.NodeText
                 tnoa(i) = tnc(i)

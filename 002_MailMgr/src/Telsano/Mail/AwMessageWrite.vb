@@ -193,13 +193,13 @@ Public Class AwMessageWrite
 
         ' MIME-Version is always written. The order of the fields in the output is fixed by this
         ' method, not by the order in which the properties were set.
-        strHeader.Append("MIME-Version: 1.0" & ChrW(13) & ChrW(10))
+        strHeader.Append("MIME-Version: 1.0" & CRLF)
         '---------------------------
         If Me._body.PartMessages Is Nothing Then
             ' With no parts, the top-level type is text/plain and uses the charset's WebName, for
             ' example "utf-8" for UTF-8.
             strHeader.Append("Content-Type: text/plain; charset=""" & _
-                             Me._charsetEnc.WebName & """" & ChrW(13) & ChrW(10))
+                             Me._charsetEnc.WebName & """" & CRLF)
 
             strHeader.Append("Content-Transfer-Encoding: " & _
                              Me._contentTransferEncoding & CRLF)
@@ -208,7 +208,7 @@ Public Class AwMessageWrite
             ' here is the GUID; a boundary taken from AdditionalFields below changes only the
             ' delimiter lines in the body.
             strHeader.Append("Content-Type: multipart/mixed; boundary=""" & _
-                             boundary & """" & ChrW(13) & ChrW(10))
+                             boundary & """" & CRLF)
         End If
         '---------------------------
 
@@ -275,7 +275,7 @@ Public Class AwMessageWrite
                 strBody.Append(Me._body.PartMessages(i) & CRLF)
             Next
             '終端を示す、任意の境界文字列の末尾に--という文字を追加する
-            strBody.Append("--" & boundary & "--" & ChrW(13) & ChrW(10))
+            strBody.Append("--" & boundary & "--" & CRLF)
         End If
 
         ' Every header line already ends in CRLF, so this CRLF makes the empty line that separates

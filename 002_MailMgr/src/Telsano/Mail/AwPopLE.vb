@@ -460,8 +460,8 @@ Public Class AwPopLE
             ' Collapsing CRLF to CR allows a split on one character. Index 0 is the status line
             ' and is skipped, and collection stops at the "." line. For example, "+OK" CRLF "1
             ' 120" CRLF "2 200" CRLF "." CRLF gives {"1 120", "2 200"}.
-            Dim tmp As String = retData.Replace(CRLF, ChrW(13))
-            Dim arrTmps As String() = tmp.Split(ChrW(13))
+            Dim tmp As String = retData.Replace(CRLF, ControlChars.Cr)
+            Dim arrTmps As String() = tmp.Split(ControlChars.Cr)
             Dim count As Integer = 0
             Dim arrTmp(arrTmps.Length - 1) As String
             For i As Integer = 0 To arrTmps.Length - 1
@@ -504,8 +504,8 @@ Public Class AwPopLE
         retData = receiveMessageTextToEnd(System.Text.Encoding.ASCII)
         ' Same format as LIST, with each entry holding the message number and the unique ID.
         If retData.StartsWith("+OK") Then
-            Dim tmp As String = retData.Replace(CRLF, ChrW(13))
-            Dim arrTmps As String() = tmp.Split(ChrW(13))
+            Dim tmp As String = retData.Replace(CRLF, ControlChars.Cr)
+            Dim arrTmps As String() = tmp.Split(ControlChars.Cr)
             Dim count As Integer = 0
             Dim arrTmp(arrTmps.Length - 1) As String
             For i As Integer = 0 To arrTmps.Length - 1

@@ -155,7 +155,7 @@ Public Class AwBodyRead
 
             ' A line holding only a dot ends a mail transmission. Everything from it on is
             ' dropped, so "a" CRLF "." CRLF "b" becomes "a".
-            If CInt(work_body.IndexOf(CRLF & "." & CRLF)) >= 0 Then
+            If work_body.IndexOf(CRLF & "." & CRLF) >= 0 Then
                 ' Removed Period line.
                 work_body = work_body.Substring(0, work_body.IndexOf(CRLF & "." & CRLF))
 
@@ -233,7 +233,7 @@ Public Class AwBodyRead
             ' CRLF "--xy" CRLF "B" CRLF "--xy--", the start is 0+4+2=6 and the split yields "A"
             ' and "B".
             Dim starterPosizion As Integer = _
-                    CInt(work_body.IndexOf("--" & _boundary)) + _
+                    work_body.IndexOf("--" & _boundary) + _
                     ("--" & _boundary).Length + CRLF.Length
             Dim takeCount As Integer = finishPosizion - starterPosizion
 

@@ -281,7 +281,7 @@ Public Class AwPop
 		strArrary = receiveMessageTextToEnd(Encoding.ASCII)
 
 		If (strArrary.StartsWith("+OK")) Then
-			Dim vals    As String() = strArrary.Replace(CRLF, vbCr).Split(Chr(13))
+			Dim vals    As String() = strArrary.Replace(CRLF, vbCr).Split(vbCr)
 			Dim valcnt  As Integer  = 0
 			Dim temp As String() = New String(vals.Length - 1) {}
 
@@ -317,7 +317,7 @@ Public Class AwPop
 		strArrary = receiveMessageTextToEnd(Encoding.ASCII)
 
 		If (strArrary.StartsWith("+OK")) Then
-			Dim vals    As String() = strArrary.Replace(CRLF, vbCr).Split(Chr(13))
+			Dim vals    As String() = strArrary.Replace(CRLF, vbCr).Split(vbCr)
 			Dim valcnt  As Integer  = 0
 			Dim temp As String() = New String(vals.Length - 1) {}
 
