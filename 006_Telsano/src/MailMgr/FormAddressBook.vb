@@ -148,10 +148,16 @@ Public Class FormAddressBook
                     name = curentLine.Split(":")(1)
                 ElseIf curentLine.ToUpper.StartsWith("EMAIL") = True Then
                     email = curentLine.Split(":")(1)
-                ElseIf curentLine.ToUpper.StartsWith("END") = True Then
-                    Dim drCard As DataRow = _dv.Table.NewRow()
-                    drCard("adr_id") = uniqueKey : drCard("adr_name") = name : drCard("adr_email") = email
-                    _dv.Table.Rows.Add(drCard)
+                End If
+                If curentLine.ToUpper.StartsWith("END") = True _
+                        OrElse (sr.Peek() < 0 AndAlso (name <> "" OrElse email <> "")) Then
+                    Dim drAddress As DataRow = _dv.Table.NewRow()
+                    drAddress.BeginEdit()
+                    drAddress("adr_id") = uniqueKey
+                    drAddress("adr_name") = name
+                    drAddress("adr_email") = email
+                    drAddress.EndEdit()
+                    _dv.Table.Rows.Add(drAddress)
                     uniqueKey = Guid.NewGuid : name = "" : email = ""
                 End If
             End While
@@ -159,15 +165,6 @@ Public Class FormAddressBook
             sr = Nothing
             GC.Collect() : GC.WaitForPendingFinalizers()
 
-            If name <> "" OrElse email <> "" Then
-                Dim drAddress As DataRow = _dv.Table.NewRow()
-                drAddress.BeginEdit()
-                drAddress("adr_id") = uniqueKey
-                drAddress("adr_name") = name
-                drAddress("adr_email") = email
-                drAddress.EndEdit()
-                _dv.Table.Rows.Add(drAddress)
-            End If
             ' The store is updated after every file, so files read before a failure stay saved.
             _dbExData.Update()
             setupListViewValue()
