@@ -76,6 +76,7 @@ Public Class FormDlgAbout
         ' instead.
         If Not (r = IntPtr.Zero) Then
             appIcon = System.Drawing.Icon.FromHandle(fi.hIcon).ToBitmap()
+            apiDestroyIcon(fi.hIcon)
         Else
             appIcon = System.Drawing.SystemIcons.Application.ToBitmap()
         End If
@@ -92,6 +93,10 @@ Public Class FormDlgAbout
         ByRef psfi As SHFILEINFO, _
         ByVal cbFileInfo As Integer, _
         ByVal uFlags As Integer) As IntPtr
+    End Function
+
+    <DllImport("user32.dll", EntryPoint:="DestroyIcon")> Private Shared Function apiDestroyIcon( _
+        ByVal hIcon As IntPtr) As Boolean
     End Function
 
     ''' <summary>
