@@ -31,8 +31,14 @@ Namespace Telsano.Setting
         End Sub
 
         Public Function GetValue(ByVal section As String, ByVal key As String, ByVal defaultValue As String) As String
-            Dim buffer As New StringBuilder(256)
-            apiGetPrivateProfileString(section, key, defaultValue, buffer, 256, Me._fileName)
+            Dim size As Integer = 256
+            Dim buffer As New StringBuilder(size)
+            Dim length As Integer = apiGetPrivateProfileString(section, key, defaultValue, buffer, size, Me._fileName)
+            Do While length >= size - 2
+                size *= 2
+                buffer = New StringBuilder(size)
+                length = apiGetPrivateProfileString(section, key, defaultValue, buffer, size, Me._fileName)
+            Loop
 
             Return buffer.ToString
         End Function
