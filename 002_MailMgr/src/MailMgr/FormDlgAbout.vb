@@ -67,6 +67,8 @@ Namespace MailMgr
             If nRes <> IntPtr.Zero Then
                 Dim icn As System.Drawing.Icon = System.Drawing.Icon.FromHandle(sfi.hIcon)
                 img = icn.ToBitmap()
+                icn.Dispose()
+                apiDestroyIcon(sfi.hIcon)
             Else
                 ' ERROR.
                 img = System.Drawing.SystemIcons.Application.ToBitmap()
@@ -88,6 +90,7 @@ Namespace MailMgr
         End Structure
 
         Private Declare Function apiSHGetFileInfo Lib "shell32.dll" Alias "SHGetFileInfo" (ByVal pszPath As String, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlags As Integer) As IntPtr
+        Private Declare Function apiDestroyIcon Lib "user32.dll" Alias "DestroyIcon" (ByVal hIcon As IntPtr) As Boolean
         Private Const MAX_PATH As Integer = 260
         ''' <summary>
         ''' SHGFI_ICON makes the call fill hIcon. The large-icon flag is zero, so it only records
