@@ -361,7 +361,9 @@ Partial Public Class FormMain
                         lvi.Items(lvi.Items.Count - 1).Focused = True
                     End If
                 End If
-                lvi.EnsureVisible(lvi.SelectedIndices(0))
+                If 0 < lvi.SelectedIndices.Count Then
+                    lvi.EnsureVisible(lvi.SelectedIndices(0))
+                End If
                 lvi.EndUpdate()
             End If
         End If
@@ -471,9 +473,9 @@ Partial Public Class FormMain
             ' leaves no stale message on screen.
             richDisplayText.ForeColor = SystemColors.GrayText
             listViewPartMessage.ForeColor = SystemColors.GrayText
-            richDisplayText.ContextMenu = Nothing
-            listViewMessage.ContextMenu = Nothing
-            listViewPartMessage.ContextMenu = Nothing
+            richDisplayText.ContextMenuStrip = Nothing
+            listViewMessage.ContextMenuStrip = Nothing
+            listViewPartMessage.ContextMenuStrip = Nothing
             richDisplayText.Clear()
             listViewPartMessage.Items.Clear()
             If listViewMessage.Items.Count = 0 Then
@@ -531,8 +533,8 @@ Partial Public Class FormMain
                         End If
                     Next
                 End If
+                richDisplayText.Text = dr2("md2_text").ToString()
             End If
-            richDisplayText.Text = dr2("md2_text").ToString()
             senderAddress = dr1("md1_from").ToString()
             receiverAddress = dr1("md1_to").ToString()
             subject = dr1("md1_subject").ToString()
