@@ -282,14 +282,22 @@ Partial Public Class FormMain
             ' A cache file is kept for CacheKeepDays after its last write. With 7 days, a file
             ' last written 8 days ago is deleted and one written 6 days ago is kept.
             If d.AddDays(AppCommon.CacheKeepDays) < DateTime.Now Then
-                File.Delete(fi(i))
+                Try
+                    File.Delete(fi(i))
+                Catch ex As IOException
+                    'pass
+                End Try
             End If
         Next
 
         'Delete all files in the WorkSpace directory.
         fi = Directory.GetFiles(AppCommon.AppWorkSpacePath)
         For i = 0 To fi.Length - 1
-            File.Delete(fi(i))
+            Try
+                File.Delete(fi(i))
+            Catch ex As IOException
+                'pass
+            End Try
         Next
 
         'Release memory.
@@ -702,7 +710,7 @@ Partial Public Class FormMain
     ''' which then force the connection closed.
     ''' </summary>
     Private Sub menuMailBreak_Click(ByVal sender As Object, ByVal e As EventArgs) Handles menuMailBreak.Click
-        _breakRequested = True
+        If _isSending OrElse _isReceiving Then _breakRequested = True
     End Sub
 
     Private Sub menuMailOpened_Click(ByVal sender As Object, ByVal e As EventArgs) Handles menuMailOpened.Click
