@@ -114,7 +114,11 @@ Namespace Telsano.Data
             End Try
             ' setupColsSchema must run first because the command builders read the column lists it
             ' fills.
-            setupColsSchema()
+            Try
+                setupColsSchema()
+            Catch
+                Return False
+            End Try
             setupUpdateCommand()
             setupInsertCommand()
             setupDeleteCommand()
@@ -822,8 +826,7 @@ Namespace Telsano.Data
                 _connection.Close()
             Catch
                 _connection.Close()
-                ' On failure, the previous column lists stay as they are.
-                Exit Sub
+                Throw
             End Try
 
             Dim i, j As Integer
