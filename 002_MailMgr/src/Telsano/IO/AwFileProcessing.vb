@@ -243,7 +243,8 @@ Namespace Telsano.IO
             Dim fileBase As String = System.IO.Path.GetDirectoryName(srcPath)
             Dim fileTitle As String = System.IO.Path.GetFileNameWithoutExtension(srcPath)
             Dim fileExt As String = System.IO.Path.GetExtension(srcPath)
-            Dim u1 As String = fileBase + "\" + fileTitle
+            Dim u1 As String = fileTitle
+            If Not String.IsNullOrEmpty(fileBase) Then u1 = fileBase + "\" + fileTitle
             Dim dstPath As String = u1
 
             If System.IO.File.Exists(u1 + fileExt) Then
