@@ -93,13 +93,18 @@ Public Class AwMessageRead
 
         'ヘッダー部分とボディー部分に分ける
         Dim n As Integer = Me._srcMessage.IndexOf(CRLF & CRLF)
-        ' IndexOf returns -1 when there is no blank line and 0 when the text starts with one. Both
-        ' cases go to the Else branch.
-        If 0 < n Then
+        Dim skip As Integer = 4
+        If Me._srcMessage.StartsWith(CRLF, System.StringComparison.Ordinal) Then
+            n = 0
+            skip = 2
+        End If
+        ' IndexOf returns -1 when there is no blank line; that case goes to the Else branch. When
+        ' the text starts with an empty line, the header is empty and the rest is the body.
+        If 0 <= n Then
             Me._headerText = Me._srcMessage.Substring(0, n)
-            ' Skip the 4 characters of CRLF CRLF. For "A: b" CRLF CRLF "hi", n is 4, the header is
-            ' "A: b" and the body is "hi".
-            Me._bodyText = Me._srcMessage.Substring(n + 4)
+            ' Skip the separator: 4 characters of CRLF CRLF, or 2 when the text starts with an
+            ' empty line. For "A: b" CRLF CRLF "hi", n is 4, the header is "A: b" and the body is "hi".
+            Me._bodyText = Me._srcMessage.Substring(n + skip)
 
             Me._header = New AwHeaderRead(Me._headerText, Me._charsetEnc)
             ' The body parser needs three values from the parsed header, so the header must be
@@ -110,7 +115,7 @@ Public Class AwMessageRead
                                       Me._header.Content_Disposition, _
                                       Me._charsetEnc)
         Else
-            'n が 0 以下の場合、区切り（改行が２連続で続く）が見つからないということになる。
+            'n が 0 未満の場合、区切り（改行が２連続で続く）が見つからないということになる。
             'この場合、すべてヘッダー部分として扱うことにする。
             Me._header = New AwHeaderRead(Me._srcMessage, Me._charsetEnc)
             ' HeaderText and BodyText stay "" on this path, even though Header was parsed from the
