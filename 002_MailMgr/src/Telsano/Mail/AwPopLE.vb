@@ -335,7 +335,7 @@ Public Class AwPopLE
                     tmp &= System.Text.Encoding.ASCII.GetString(resData, 0, bytes)
                 End If
 
-            Loop While 0 < bytes AndAlso Not tmp.EndsWith(CRLF & "." & CRLF)
+            Loop While 0 < bytes AndAlso Not tmp.EndsWith(CRLF & "." & CRLF) AndAlso Not (ms.GetBuffer()(0) = AscW("-"c) AndAlso tmp.EndsWith(CRLF))
 
             ' If the connection closes before the terminator arrives, the result is "".
             If Not tmp.EndsWith(CRLF & "." & CRLF) Then Throw New System.IO.IOException()
@@ -396,7 +396,7 @@ Public Class AwPopLE
                     tmp &= System.Text.Encoding.ASCII.GetString(resData, 0, bytes)
                 End If
 
-            Loop While 0 < bytes AndAlso Not tmp.EndsWith(CRLF & "." & CRLF)
+            Loop While 0 < bytes AndAlso Not tmp.EndsWith(CRLF & "." & CRLF) AndAlso Not (ms.GetBuffer()(0) = AscW("-"c) AndAlso tmp.EndsWith(CRLF))
 
             If Not tmp.EndsWith(CRLF & "." & CRLF) Then Throw New System.IO.IOException()
 
