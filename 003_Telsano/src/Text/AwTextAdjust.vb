@@ -136,7 +136,7 @@ Namespace Text
                         tempIdx = 1
                     End If
                 Else
-                    If str = ControlChars.Lf Then
+                    If str = ControlChars.Lf OrElse str = ControlChars.Cr Then
                         tempType = textType.NL
                         tempIdx = 0
                     Else
