@@ -6,7 +6,8 @@
  * points the program imports, with Windows-compatible signatures and results.
  * MailMgr.exe.config maps "user32.dll" and "shell32.dll" to libmailmgrwin.so.
  *
- * user32 (callers: AwControlUtility.vb, AwListViewSort.vb, AwFolderDialog.vb)
+ * user32 (callers: AwControlUtility.vb, AwListViewSort.vb, AwFolderDialog.vb,
+ *   and DestroyIcon for AwIcon.vb and FormDlgAbout.vb)
  *   The window handles the program has are those of Mono's own managed
  *   controls, which no native code can reach, so SendMessage answers as a
  *   harmless stand-in: EM_GETSCROLLPOS reports 0,0, EM_SETSCROLLPOS succeeds,
@@ -23,8 +24,8 @@
  *     GdipCreateBitmapFromHICON, so the icon is a transparent 32bppARGB
  *     GpBitmap (16x16 with SHGFI_SMALLICON, else 32x32) made with libgdiplus
  *     (dlopen'ed: it is the library Mono's System.Drawing already uses).
- *     Mono never frees an icon made by FromHandle and there is no DestroyIcon
- *     here, so one bitmap per size is made and shared.
+ *     Each call makes a new one; DestroyIcon (user32) frees it, as the
+ *     callers do once FromHandle has cloned it.
  *   Item ID lists (pidls) are real ITEMIDLIST shapes: the empty list (the
  *     desktop, namespace root) or one SHITEMID holding an absolute path, or
  *     "::{CLSID}" for a virtual folder (no file-system path), then a 0 USHORT.
@@ -587,45 +588,50 @@ typedef struct {
 #define PIXEL_FORMAT_32BPP_ARGB 0x26200A
 
 static pthread_mutex_t icon_lock = PTHREAD_MUTEX_INITIALIZER;
-static void *placeholder_icons[2]; /* [0] large 32x32, [1] small 16x16 */
+static void *gdiplus;
 
+/* A new blank icon for each call; its owner frees it with DestroyIcon. */
 static void *placeholder_icon(int small)
 {
     typedef int (*create_fn)(int, int, int, int, unsigned char *, void **);
     typedef int (*startup_fn)(uintptr_t *, const GdiplusStartupInput *, void *);
-    static void *gdiplus;
     void *bmp = NULL;
 
     pthread_mutex_lock(&icon_lock);
-    if (!placeholder_icons[small]) {
-        if (!gdiplus)
-            gdiplus = dlopen("libgdiplus.so.0", RTLD_NOW);
-        if (!gdiplus)
-            gdiplus = dlopen("libgdiplus.so", RTLD_NOW);
-        if (gdiplus) {
-            create_fn create = (create_fn)dlsym(gdiplus, "GdipCreateBitmapFromScan0");
-            startup_fn startup = (startup_fn)dlsym(gdiplus, "GdiplusStartup");
-            int size = small ? 16 : 32;
-            if (create) {
-                /* scan0 NULL: libgdiplus allocates the (zeroed, transparent) pixels */
-                int st = create(size, size, 0, PIXEL_FORMAT_32BPP_ARGB, NULL, &bmp);
-                if (st == GDIP_NOT_INITIALIZED && startup) {
-                    GdiplusStartupInput in = {1, NULL, 0, 0};
-                    uintptr_t token = 0;
-                    void *out[2] = {NULL, NULL};
-                    if (startup(&token, &in, out) == GDIP_OK)
-                        st = create(size, size, 0, PIXEL_FORMAT_32BPP_ARGB, NULL, &bmp);
-                }
-                if (st == GDIP_OK)
-                    placeholder_icons[small] = bmp;
+    if (!gdiplus)
+        gdiplus = dlopen("libgdiplus.so.0", RTLD_NOW);
+    if (!gdiplus)
+        gdiplus = dlopen("libgdiplus.so", RTLD_NOW);
+    if (gdiplus) {
+        create_fn create = (create_fn)dlsym(gdiplus, "GdipCreateBitmapFromScan0");
+        startup_fn startup = (startup_fn)dlsym(gdiplus, "GdiplusStartup");
+        int size = small ? 16 : 32;
+        if (create) {
+            /* scan0 NULL: libgdiplus allocates the (zeroed, transparent) pixels */
+            int st = create(size, size, 0, PIXEL_FORMAT_32BPP_ARGB, NULL, &bmp);
+            if (st == GDIP_NOT_INITIALIZED && startup) {
+                GdiplusStartupInput in = {1, NULL, 0, 0};
+                uintptr_t token = 0;
+                void *out[2] = {NULL, NULL};
+                if (startup(&token, &in, out) == GDIP_OK)
+                    st = create(size, size, 0, PIXEL_FORMAT_32BPP_ARGB, NULL, &bmp);
             }
+            if (st != GDIP_OK)
+                bmp = NULL;
         }
-        if (!placeholder_icons[small])
-            fprintf(stderr, "SHGetFileInfo stand-in: cannot make an icon with libgdiplus\n");
     }
-    bmp = placeholder_icons[small];
     pthread_mutex_unlock(&icon_lock);
+    if (!bmp)
+        fprintf(stderr, "SHGetFileInfo stand-in: cannot make an icon with libgdiplus\n");
     return bmp;
+}
+
+/* user32 DestroyIcon: frees an icon that SHGetFileInfo handed out. */
+int DestroyIcon(void *hIcon)
+{
+    typedef int (*dispose_fn)(void *);
+    dispose_fn dispose = gdiplus ? (dispose_fn)dlsym(gdiplus, "GdipDisposeImage") : NULL;
+    return hIcon && dispose && dispose(hIcon) == GDIP_OK;
 }
 
 uintptr_t SHGetFileInfo(const char *pszPath, uint32_t dwFileAttributes, SHFILEINFOA *psfi,

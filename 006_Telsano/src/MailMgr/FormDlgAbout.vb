@@ -39,6 +39,13 @@ Public Class FormDlgAbout
     <DllImport("shell32.dll", EntryPoint:="SHGetFileInfo")> _
     Private Shared Function apiSHGetFileInfo(ByVal pszPath As String, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlags As Integer) As IntPtr
     End Function
+
+    '/// <summary>
+    '/// Win32 DestroyIcon関数
+    '/// </summary>
+    <DllImport("user32.dll", EntryPoint:="DestroyIcon")> _
+    Private Shared Function apiDestroyIcon(ByVal hIcon As IntPtr) As Boolean
+    End Function
 #End Region
 
     Public Sub New()
@@ -99,7 +106,13 @@ Public Class FormDlgAbout
                                               Marshal.SizeOf(sfi), _
                                               SHGFI_ICON Or SHGFI_LARGEICON)
         If Not hRet.Equals(IntPtr.Zero) Then
-            Return Icon.FromHandle(sfi.hIcon).ToBitmap
+            Try
+                Using ico As System.Drawing.Icon = Icon.FromHandle(sfi.hIcon)
+                    Return ico.ToBitmap
+                End Using
+            Finally
+                apiDestroyIcon(sfi.hIcon)
+            End Try
         Else
             Return SystemIcons.Application.ToBitmap
         End If
