@@ -11,10 +11,15 @@ Public NotInheritable Class FormDlgReceived
     End Property
 
     ''' <summary>
-    ''' Closing is always cancelled and the form only hidden, so the single shared instance is never
+    ''' Closing by the user is cancelled and the form only hidden, so the single shared instance is never
     ''' disposed and can be shown again.
     ''' </summary>
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
+        Dim closingArgs As System.Windows.Forms.FormClosingEventArgs = TryCast(e, System.Windows.Forms.FormClosingEventArgs)
+        If closingArgs IsNot Nothing AndAlso closingArgs.CloseReason <> System.Windows.Forms.CloseReason.UserClosing Then
+            MyBase.OnClosing(e)
+            Return
+        End If
         e.Cancel = True
         Me.Hide()
     End Sub
