@@ -479,7 +479,7 @@ Namespace MailMgr
                             lv.Items(lv.Items.Count - 1).Focused = True
                         End If
                     End If
-                    lv.EnsureVisible(lv.SelectedIndices(0))
+                    If 0 < lv.SelectedIndices.Count Then lv.EnsureVisible(lv.SelectedIndices(0))
                     lv.EndUpdate()
                 End If
 
@@ -674,7 +674,7 @@ Namespace MailMgr
 
                 End If
 
-                richDisplayText.Text = ddr("md2_text").ToString()
+                If ddr IsNot Nothing Then richDisplayText.Text = ddr("md2_text").ToString()
 
                 Dim senderStr As String = mdr("md1_from").ToString()
                 Dim toStr As String = mdr("md1_to").ToString()
