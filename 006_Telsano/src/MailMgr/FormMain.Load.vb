@@ -50,6 +50,10 @@ Partial Public Class FormMain
 
         dr = MessageBox.Show(mes, "Confirmation", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Information)
 
+        If dr = DialogResult.Cancel Then
+            Exit Sub
+        End If
+
         If dr = DialogResult.Yes Then
 
             Dim folderDialog As New AwFolderDialog
