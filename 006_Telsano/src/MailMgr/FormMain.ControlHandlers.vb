@@ -126,17 +126,21 @@ Namespace MailMgr
 				Dim tmpByte As Integer
 
 				fs = New FileStream(fullFileName, FileMode.Create, FileAccess.Write)
-				' Copies the body one byte at a time. ReadByte returns -1 at the end of the
-				' stream.
-				Do While True
-					tmpByte = stm.ReadByte()
-					If tmpByte = -1 Then Exit Do
-					fs.WriteByte(Convert.ToByte(tmpByte))
-				Loop
-				' Closed before AwIni opens the same path, so the write handle is released.
-				fs.Close()
+				Try
+					' Copies the body one byte at a time. ReadByte returns -1 at the end of the
+					' stream.
+					Do While True
+						tmpByte = stm.ReadByte()
+						If tmpByte = -1 Then Exit Do
+						fs.WriteByte(Convert.ToByte(tmpByte))
+					Loop
+				Finally
+					' Closed before AwIni opens the same path, so the write handle is released.
+					fs.Close()
 
-				stm.Close()
+					stm.Close()
+					httRes.Close()
+				End Try
 				fileName = Nothing
 
 				Dim verLast As System.Version
@@ -290,6 +294,9 @@ Namespace MailMgr
 					node.BackColor = SystemColors.Highlight
 					node.ForeColor = SystemColors.HighlightText
 				End If
+			ElseIf Not _currentDragOverNode Is Nothing Then
+				_currentDragOverNode.BackColor = SystemColors.Window
+				_currentDragOverNode.ForeColor = SystemColors.WindowText
 			End If
 			' Also set when the pointer is over no node, so re-entering any node restarts the
 			' hover timer.
