@@ -143,10 +143,12 @@ Namespace Telsano.ComponentExtension
 						' Setting HDF_SORTUP also clears HDF_SORTDOWN (0x200), so a column that
 						' was descending never shows both arrows.
 						hdi.fmt = (hdi.fmt And &HFFFFFDFF) Or Win32.HDF_SORTUP
-					Else ' ** Descending
+					ElseIf _sorter.SortOrder = Windows.Forms.SortOrder.Descending Then ' ** Descending
 						' This mirrors the ascending case: 0x400 (HDF_SORTUP) is cleared before
 						' HDF_SORTDOWN is set.
 						hdi.fmt = (hdi.fmt And &HFFFFFBFF) Or Win32.HDF_SORTDOWN
+					Else
+						hdi.fmt = hdi.fmt And &HFFFFFBFF And &HFFFFFDFF
 					End If
 				Else
 					' Every other column loses both arrow bits, while its other format bits are
