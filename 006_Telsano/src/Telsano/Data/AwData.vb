@@ -416,6 +416,10 @@ Namespace Telsano.Data
 			Catch ex As Exception
 				rtn = False
 			Finally
+				sw.Close()
+				If Not rtn Then
+					File.Delete(outputDirectlyPath & "\schema.ini")
+				End If
 				sw = Nothing
 				rs = Nothing
 				db = Nothing
