@@ -153,7 +153,7 @@ Namespace Telsano.ExEncoding
         End Function
 
 
-        Public Function DecodeToBytes(ByVal srcText As String, ByVal detectedError As Boolean) As Byte()
+        Public Function DecodeToBytes(ByVal srcText As String, ByRef detectedError As Boolean) As Byte()
 
             Dim msOutput As New System.IO.MemoryStream
             Dim n1, b1, b2, b3, b4 As Integer
