@@ -28,6 +28,7 @@ Namespace Telsano.IO
                 str = srReader.ReadToEnd
                 srReader.Close()
             Catch
+                str = Nothing
             End Try
             srReader = Nothing
 
@@ -60,7 +61,15 @@ Namespace Telsano.IO
                 ' Catch then returns Nothing.
                 intFileLength = CInt(fsFileStream.Length)
                 ReDim bBuffer(0 To intFileLength - 1)
-                fsFileStream.Read(bBuffer, 0, intFileLength)
+                Dim intOffset As Integer = 0
+                Dim intCount As Integer
+                Do While intOffset < intFileLength
+                    intCount = fsFileStream.Read(bBuffer, intOffset, intFileLength - intOffset)
+                    If intCount = 0 Then
+                        Throw New EndOfStreamException()
+                    End If
+                    intOffset += intCount
+                Loop
                 fsFileStream.Close()
             Catch
                 bBuffer = Nothing
@@ -317,13 +326,13 @@ Namespace Telsano.IO
             Dim strBasePath As String
             Dim strResult As String
 
-            ' Directory and name are joined with "\". For example, when "C:\m\a.eml" exists the
+            ' Directory and name are joined with Path.Combine. For example, when "C:\m\a.eml" exists the
             ' result tries "C:\m\a(1).eml", then "(2)", and so on. A free path comes back
             ' unchanged.
             strDirectoryName = Path.GetDirectoryName(srcPath)
             strFileName = Path.GetFileNameWithoutExtension(srcPath)
             strExtension = Path.GetExtension(srcPath)
-            strBasePath = strDirectoryName & "\" & strFileName
+            strBasePath = Path.Combine(strDirectoryName, strFileName)
             strResult = strBasePath
             Dim n As Integer
             If File.Exists(strBasePath & strExtension) = True Then
