@@ -260,7 +260,7 @@ Public Class AwFolderDialog
         _descriptionText = descriptionText
         _initialDirectory = initialDirectory
 
-        dialogStatus = Me.ShowDialog()
+        dialogStatus = Me.ShowDialog(owner)
 
         If (dialogStatus = DialogResult.OK) Then
             selectedDir = Me.SelectedDirectory
