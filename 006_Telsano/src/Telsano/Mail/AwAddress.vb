@@ -105,7 +105,7 @@ Public Class AwAddress
 	''' <returns>取り出したメールアドレス。不正の場合""を返します。</returns>
 	''' <remarks></remarks>
 	Private Function checkAddress(ByVal src As String) As String
-		If (_setFlg) Then Return src
+		If (_setFlg AndAlso Not isInvalidAddress(src)) Then Return src
 		If (src = "") Then Return ""
 		If (isInvalidAddress(src)) Then Return ""
 		Return src
