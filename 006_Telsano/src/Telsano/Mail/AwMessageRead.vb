@@ -136,7 +136,8 @@ Public Class AwMessageRead
 						Me._header.Content_Type, Me._header.Content_Transfer_Encoding, Me._header.Content_Disposition, Me._charsetEnc)
 
 		Else
-			Me._header = New AwHeaderRead(Me._srcMessage, Me._charsetEnc)
+			Me._headerText = Me._srcMessage
+			Me._header = New AwHeaderRead(Me._headerText, Me._charsetEnc)
 			Me._body = New AwBodyRead("", "", "", "", Me._charsetEnc)
 		End If
 	End Sub
