@@ -131,7 +131,7 @@ Namespace Telsano.Text
                         coorEx = 1
                     End If
 
-                ElseIf curTemp = ControlChars.Lf Then
+                ElseIf curTemp = ControlChars.Lf OrElse curTemp = ControlChars.Cr Then
                     coorEy = textType.NL
                     coorEx = 0
                 Else
