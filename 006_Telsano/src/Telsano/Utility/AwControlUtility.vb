@@ -53,7 +53,7 @@ Namespace Telsano.Utility
             If target.Text = "" Then
                 index = 0
             Else
-                index = target.FindString(target.Text)
+                index = target.FindStringExact(target.Text)
             End If
 
             Try
