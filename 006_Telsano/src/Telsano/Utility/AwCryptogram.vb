@@ -50,13 +50,14 @@ Namespace Telsano.Utility
             End If
 
 
-            Dim des As New DESCryptoServiceProvider()
-            des.Key = key
-            des.IV = key
+            Using des As New DESCryptoServiceProvider()
+                des.Key = key
+                des.IV = key
 
-            Dim decryptor As ICryptoTransform = des.CreateDecryptor()
-            dst = decryptor.TransformFinalBlock(src, 0, src.Length)
-            decryptor.Dispose()
+                Using decryptor As ICryptoTransform = des.CreateDecryptor()
+                    dst = decryptor.TransformFinalBlock(src, 0, src.Length)
+                End Using
+            End Using
 
             Return dst
         End Function
