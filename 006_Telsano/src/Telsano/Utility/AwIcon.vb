@@ -17,6 +17,10 @@ Namespace Telsano.Utility
                                  ByVal cbFileInfo As Integer, _
                                  ByVal uFlags As Integer) As IntPtr
 
+        Private Declare Function apiDestroyIcon Lib "user32.dll" _
+                            Alias "DestroyIcon" _
+                                (ByVal hIcon As IntPtr) As Boolean
+
         Private Const MAX_PATH As Integer = 260
         Private Const SHGFI_ICON As Integer = &H100
         Private Const SHGFI_LARGEICON As Integer = &H0
@@ -63,9 +67,13 @@ Namespace Telsano.Utility
                              Marshal.SizeOf(sfi), _
                              SHGFI_ICON Or SHGFI_SMALLICON)
 
-            ' Icon.FromHandle does not take ownership, so disposing the Icon leaves the native
-            ' handle open.
-            Return Icon.FromHandle(sfi.hIcon)
+            ' Icon.FromHandle does not take ownership, so the icon is cloned into an owned copy
+            ' and the native handle from the shell is destroyed here.
+            Dim tmpIcon As Icon = Icon.FromHandle(sfi.hIcon)
+            Dim result As Icon = CType(tmpIcon.Clone(), Icon)
+            tmpIcon.Dispose()
+            apiDestroyIcon(sfi.hIcon)
+            Return result
 
         End Function
 
