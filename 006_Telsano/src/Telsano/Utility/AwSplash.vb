@@ -38,6 +38,7 @@ Namespace Telsano.Utility
             Do
                 'Windowsのメッセージをさばくためにスリープさせる
                 System.Threading.Thread.Sleep(10)
+                System.Windows.Forms.Application.DoEvents()
 
                 ' Ending needs both EndSplash and more than one second since showing, so an early
                 ' EndSplash still waits out the second.
