@@ -16,8 +16,9 @@
  *  - the default is returned (trailing blanks removed) when the file, section
  *    or key is missing;
  *  - at most nSize-1 bytes are copied, always NUL-terminated, the return value
- *    is the number of bytes copied.  Strings are UTF-8 under Mono ("ANSI"), so
- *    truncation never splits a UTF-8 sequence;
+ *    is the number of bytes copied, or nSize-1 when the value was cut short.
+ *    Strings are UTF-8 under Mono ("ANSI"), so truncation never splits a
+ *    UTF-8 sequence;
  *  - writing replaces an existing key in place (other lines are kept verbatim),
  *    adds a new key at the end of its section, or appends a new section; the
  *    file is created if missing; an empty value is written as "key=";
@@ -215,6 +216,9 @@ static int copy_out(char *dst, int size, const char *src, size_t n)
         /* back off to the start of a UTF-8 character */
         while (n > 0 && ((unsigned char)src[n] & 0xC0) == 0x80)
             n--;
+        memcpy(dst, src, n);
+        dst[n] = '\0';
+        return size - 1; /* cut short: Windows answers nSize-1 */
     }
     memcpy(dst, src, n);
     dst[n] = '\0';

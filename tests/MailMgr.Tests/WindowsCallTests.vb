@@ -22,9 +22,9 @@ Namespace MailMgr.Tests
             Assert.Equal("640", ini.GetValue("FormMain", "Width", ""))
             Assert.Equal("", ini.GetValue("MailMgr", "FromName", "dflt"))
             Assert.Contains("FromName=" & vbCrLf, File.ReadAllText(iniFile.Replace("\", "/")))
-            ' GetValue reads at most 255 characters.
+            ' A value longer than the first buffer is read whole.
             ini.WriteValue("MailMgr", "Long", New String("x"c, 300))
-            Assert.Equal(255, ini.GetValue("MailMgr", "Long", "").Length)
+            Assert.Equal(300, ini.GetValue("MailMgr", "Long", "").Length)
         End Sub
 
         <Fact>

@@ -53,8 +53,13 @@ Namespace Telsano.Setting
 
         ''' <summary>Obtains the value of the initialization file (ini).</summary>
         Public Function GetValue(ByVal section As String, ByVal key As String, ByVal defaultValue As String) As String
-            Dim buf As New StringBuilder(256)
-            apiGetPrivateProfileString(section, key, defaultValue, buf, 256, _fileName)
+            Dim size As Integer = 256
+            Dim buf As New StringBuilder(size)
+            ' A value that fills the buffer may have been cut; it is read again into a larger one.
+            Do While apiGetPrivateProfileString(section, key, defaultValue, buf, size, _fileName) >= size - 2
+                size *= 2
+                buf = New StringBuilder(size)
+            Loop
 
             Return buf.ToString()
         End Function
