@@ -66,14 +66,20 @@ Partial Public Class FormMain
             ' Only cache files older than CacheKeepDays are removed. With CacheKeepDays = 7, a
             ' file last written eight days ago is deleted and one written six days ago is kept.
             If dateTimeLastWrite.AddDays(AppCommon.CacheKeepDays) < DateTime.Now Then
-                File.Delete(filesCache(i))
+                Try
+                    File.Delete(filesCache(i))
+                Catch ex As IOException
+                End Try
             End If
         Next i
 
         ' Every workspace file is deleted on close, whatever its age.
         Dim filesWorkspace() As String = Directory.GetFiles(AppCommon.AppWorkSpacePath)
         For i = 0 To filesWorkspace.Length - 1
-            File.Delete(filesWorkspace(i))
+            Try
+                File.Delete(filesWorkspace(i))
+            Catch ex As IOException
+            End Try
         Next i
 
         GC.Collect()
