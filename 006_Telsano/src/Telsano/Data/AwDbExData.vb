@@ -211,13 +211,13 @@ Public Class AwDbExData
             ' To connect the source data base.
             _connection.Open()
             ' The schema comes from SELECT * on the whole source table, because the SQL passed to
-            ' Fill may rename, join or omit columns. On a failed read the method returns early,
-            ' and the column arrays keep whatever they held before.
+            ' Fill may rename, join or omit columns. A failed read goes on to Fill, which then
+            ' returns False.
             _tempDataAdapter.FillSchema(srcDs, SchemaType.Mapped)
             _connection.Close()
         Catch
             _connection.Close()
-            Exit Sub
+            Throw
         End Try
 
         Dim srcColsName(srcDs.Columns.Count - 1) As String
@@ -465,7 +465,11 @@ Public Class AwDbExData
             Return False
         End Try
 
-        Call setupColsSchema()
+        Try
+            Call setupColsSchema()
+        Catch
+            Return False
+        End Try
         Call setupUpdateCommand()
         Call setupInsertCommand()
         Call setupDeleteCommand()
