@@ -19,6 +19,13 @@ Namespace MailMgr.Tests
             Assert.Equal("line one" & vbCrLf & "line two end", message.Body.DisplayText)
         End Sub
 
+        <Fact>
+        Public Sub APartWithoutHeadersKeepsItsText()
+            Dim message As New AwMessageRead("Content-Type: multipart/mixed; boundary=b" & vbCrLf & vbCrLf & _
+                "--b" & vbCrLf & vbCrLf & "plain text" & vbCrLf & "--b--" & vbCrLf, Text.Encoding.ASCII)
+            Assert.Equal("plain text", message.Body.PartMessages(0).Body.DisplayText)
+        End Sub
+
     End Class
 
 End Namespace

@@ -128,9 +128,15 @@ Public Class AwMessageRead
 
 		' ヘッダとデータの分割
 		Dim sepIndex As Integer = Me._srcMessage.IndexOf(CRLF + CRLF)
-		If (0 < sepIndex) Then
+		Dim sepLength As Integer = 4
+		' A message that starts with an empty line has no header; the rest is its body.
+		If (Me._srcMessage.StartsWith(CRLF, StringComparison.Ordinal)) Then
+			sepIndex = 0
+			sepLength = 2
+		End If
+		If (0 <= sepIndex) Then
 			Me._headerText = Me._srcMessage.Substring(0, sepIndex)
-			Me._bodyText = Me._srcMessage.Substring(sepIndex + 4)
+			Me._bodyText = Me._srcMessage.Substring(sepIndex + sepLength)
 			Me._header = New AwHeaderRead(Me._headerText, Me._charsetEnc)
 			Me._body = New AwBodyRead(Me._bodyText, _
 						Me._header.Content_Type, Me._header.Content_Transfer_Encoding, Me._header.Content_Disposition, Me._charsetEnc)
