@@ -328,6 +328,23 @@ Namespace MailMgr.Tests
             End Using
         End Sub
 
+        <Fact>
+        Public Sub AnErrorReplyToRetrEndsTheRead()
+            Dim port As Integer = FakeServer("+OK" & vbCrLf, _
+                Function(line) If(line.StartsWith("RETR"), "-ERR no such message", "+OK") & vbCrLf, New List(Of String))
+            Using app As New AppSession()
+                Dim pop As Telsano.Mail.AwPop = app.Field(Of Telsano.Mail.AwPop)("_pop")
+                pop.Port = port
+                Assert.True(pop.Connect())
+                Dim message() As Byte = {}
+                Dim t As New Threading.Thread(Sub() message = pop.ReceiveMessageBytes(1))
+                t.IsBackground = True
+                t.Start()
+                Assert.True(t.Join(5000))
+                Assert.Null(message)
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

@@ -535,7 +535,7 @@ Public Class AwPop
 				Else
 					strEnd += Encoding.ASCII.GetString(byt, 0, read)
 				End If
-			Loop While (strEnd.EndsWith(CRLF + "." + CRLF) = False)
+			Loop While (strEnd.EndsWith(CRLF + "." + CRLF) = False) AndAlso Not (strBuf.GetBuffer()(0) = AscW("-"c) AndAlso strEnd.EndsWith(CRLF))
 
 			Try
 				rslt = enc.GetString(strBuf.ToArray())
@@ -583,7 +583,7 @@ Public Class AwPop
 				Else
 					strEnd += Encoding.ASCII.GetString(byt, 0, read)
 				End If
-			Loop While (strEnd.EndsWith(CRLF + "." + CRLF) = False)
+			Loop While (strEnd.EndsWith(CRLF + "." + CRLF) = False) AndAlso Not (strBuf.GetBuffer()(0) = AscW("-"c) AndAlso strEnd.EndsWith(CRLF))
 
 			byt = Nothing
 			System.GC.Collect()
