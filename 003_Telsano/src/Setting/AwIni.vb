@@ -48,12 +48,18 @@ Namespace Setting
         ''' <param name="section">Target section.</param>
         ''' <param name="key">Target key.</param>
         ''' <param name="defaultValue">Default value.</param>
-        ''' <returns>Value of the key specified. If overflows it's truncated.</returns>
-        ''' <remarks>Maximum number of characters is 255.</remarks>
+        ''' <returns>Value of the key specified.</returns>
+        ''' <remarks></remarks>
         '**************************************************************************************
         Public Function GetValue(ByVal section As String, ByVal key As String, ByVal defaultValue As String) As String
-            Dim sbReturn As New StringBuilder(256)
-            apiGetPrivateProfileString(section, key, defaultValue, sbReturn, 256, _fileName)
+            Dim size As Integer = 256
+            Dim sbReturn As New StringBuilder(size)
+            Dim length As Integer = apiGetPrivateProfileString(section, key, defaultValue, sbReturn, size, _fileName)
+            Do While length >= size - 2
+                size *= 2
+                sbReturn = New StringBuilder(size)
+                length = apiGetPrivateProfileString(section, key, defaultValue, sbReturn, size, _fileName)
+            Loop
 
             Return sbReturn.ToString()
         End Function
