@@ -27,12 +27,13 @@ Namespace Telsano.IO
             If Not (File.Exists(path)) Then Return ""
             Dim cont As String = ""
             ' The reader is created outside the Try, so a failure to open, such as a file in use,
-            ' throws to the caller. Only errors while reading are swallowed and give "".
+            ' throws to the caller. Only errors while reading are swallowed and give Nothing.
             Dim reader As New StreamReader(path, enc)
             Try
                 cont = reader.ReadToEnd()
                 reader.Close()
             Catch
+                cont = Nothing
             End Try
             reader = Nothing
             ' Forcing a collection and waiting for finalizers lets a stream left unclosed after a
@@ -56,7 +57,15 @@ Namespace Telsano.IO
                 ' Nothing.
                 fSize = CInt(fStm.Length)
                 ReDim bytes(fSize - 1)
-                fStm.Read(bytes, 0, fSize)
+                Dim offset As Integer = 0
+                Dim count As Integer
+                Do While offset < fSize
+                    count = fStm.Read(bytes, offset, fSize - offset)
+                    If count = 0 Then
+                        Throw New EndOfStreamException()
+                    End If
+                    offset += count
+                Loop
                 fStm.Close()
             Catch
                 bytes = Nothing
