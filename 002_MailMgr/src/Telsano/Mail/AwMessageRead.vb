@@ -117,9 +117,9 @@ Public Class AwMessageRead
         Else
             'n が 0 未満の場合、区切り（改行が２連続で続く）が見つからないということになる。
             'この場合、すべてヘッダー部分として扱うことにする。
-            Me._header = New AwHeaderRead(Me._srcMessage, Me._charsetEnc)
-            ' HeaderText and BodyText stay "" on this path, even though Header was parsed from the
-            ' whole message.
+            Me._headerText = Me._srcMessage
+            Me._header = New AwHeaderRead(Me._headerText, Me._charsetEnc)
+            ' HeaderText is the whole message, as Header was parsed from it; BodyText stays "".
             Me._body = New AwBodyRead("", "", "", "", Me._charsetEnc)
         End If
     End Sub
