@@ -157,8 +157,7 @@ Public Class AwListViewSort
 
         End If
 
-      ' With None, Compare returns 0 for every pair. The header still shows the down arrow,
-      ' because anything other than Ascending is drawn as down.
+      ' With None, Compare returns 0 for every pair, and the header shows no arrow.
       Case AwListViewSortType.None
         order = SortOrder.None
 
@@ -198,8 +197,10 @@ Public Class AwListViewSort
       If i = Me._sorter.ColumnIndex Then
         If Me._sorter.SortOrder = SortOrder.Ascending Then
           hdi.fmt = (hdi.fmt And Not Win32.HDF_SORTDOWN) Or Win32.HDF_SORTUP
-        Else
+        ElseIf Me._sorter.SortOrder = SortOrder.Descending Then
           hdi.fmt = (hdi.fmt And Not Win32.HDF_SORTUP) Or Win32.HDF_SORTDOWN
+        Else
+          hdi.fmt = hdi.fmt And Not Win32.HDF_SORTUP And Not Win32.HDF_SORTDOWN
         End If
 
       Else
