@@ -505,6 +505,10 @@ Namespace Telsano.Data
             Finally
 
                 ' Always release our objects, even if an error occurred.
+                sw.Close()
+                If Not ret Then
+                    System.IO.File.Delete(outputDirectlyPath & "\schema.ini")
+                End If
                 sw = Nothing
                 rsDb = Nothing
                 dbDb = Nothing
