@@ -445,6 +445,10 @@ Public Class AwDao
             bResult = False
         Finally
             ' release resources
+            swSchema.Close()
+            If Not bResult Then
+                File.Delete(outputDirectlyPath & "\schema.ini")
+            End If
             swSchema = Nothing
             rs = Nothing
             db = Nothing
