@@ -38,7 +38,7 @@ Namespace Telsano.Utility
             If target.Text = "" Then
                 itemIndex = 0
             Else
-                itemIndex = target.FindString(target.Text)
+                itemIndex = target.FindStringExact(target.Text)
             End If
 
             Try
