@@ -58,7 +58,7 @@ Namespace Utility
             If target.Text = "" Then
                 i = 0
             Else
-                i = target.FindString(target.Text)
+                i = target.FindStringExact(target.Text)
             End If
             Try
                 target.SelectedIndex = i
