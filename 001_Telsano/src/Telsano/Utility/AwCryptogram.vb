@@ -28,15 +28,15 @@ Namespace Telsano.Utility
             If src Is Nothing OrElse src.Length = 0 Then Return dst
             If key Is Nothing OrElse key.Length = 0 Then Return dst
 
-            Dim des As DESCryptoServiceProvider = New DESCryptoServiceProvider()
+            Using des As DESCryptoServiceProvider = New DESCryptoServiceProvider()
 
-            des.Key = key
-            des.IV = key
+                des.Key = key
+                des.IV = key
 
-            Dim enc As ICryptoTransform = des.CreateDecryptor()
-            dst = enc.TransformFinalBlock(src, 0, src.Length)
-
-            enc.Dispose()
+                Using enc As ICryptoTransform = des.CreateDecryptor()
+                    dst = enc.TransformFinalBlock(src, 0, src.Length)
+                End Using
+            End Using
 
             Return dst
         End Function
