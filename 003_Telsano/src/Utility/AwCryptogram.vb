@@ -46,13 +46,14 @@ Namespace Utility
             If src Is Nothing OrElse src.Length = 0 Then Return dst
             If key Is Nothing OrElse key.Length = 0 Then Return dst
 
-            Dim crypt As DESCryptoServiceProvider = New DESCryptoServiceProvider()
-            crypt.Key = key
-            crypt.IV = key
+            Using crypt As DESCryptoServiceProvider = New DESCryptoServiceProvider()
+                crypt.Key = key
+                crypt.IV = key
 
-            Dim crypto As ICryptoTransform = crypt.CreateDecryptor()
-            dst = crypto.TransformFinalBlock(src, 0, src.Length)
-            crypto.Dispose()
+                Using crypto As ICryptoTransform = crypt.CreateDecryptor()
+                    dst = crypto.TransformFinalBlock(src, 0, src.Length)
+                End Using
+            End Using
             Return dst
         End Function
 
