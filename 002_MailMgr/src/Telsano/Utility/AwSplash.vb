@@ -46,6 +46,7 @@ Public Class AwSplash
         ' which is one second at 100 ns per tick. It polls every 10 ms.
         Do
             Threading.Thread.Sleep(10)
+            System.Windows.Forms.Application.DoEvents()
         Loop Until _requestedToEnd AndAlso TimeSpan.TicksPerSecond < Date.Now.Ticks - s1
         _splashScreen.Hide()
         _splashScreen.Close()
