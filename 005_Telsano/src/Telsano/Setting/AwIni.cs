@@ -61,8 +61,15 @@ namespace Telsano.Setting
         /// <returns>Value</returns>
         public string GetValue(string section, string key, string defaultValue)
         {
-            StringBuilder returnedString = new StringBuilder(256);
-            apiGetPrivateProfileString(section, key, defaultValue, returnedString, 256, _fileName);
+            int size = 256;
+            StringBuilder returnedString = new StringBuilder(size);
+            int length = apiGetPrivateProfileString(section, key, defaultValue, returnedString, size, _fileName);
+            while (length >= size - 2)
+            {
+                size *= 2;
+                returnedString = new StringBuilder(size);
+                length = apiGetPrivateProfileString(section, key, defaultValue, returnedString, size, _fileName);
+            }
             return returnedString.ToString();
         }
 
