@@ -2091,7 +2091,10 @@ namespace MailMgr
 						targetListView.Items[targetListView.Items.Count - 1].Focused = true;
 					}
 				}
-				targetListView.EnsureVisible(targetListView.SelectedIndices[0]);
+				if (0 < targetListView.SelectedIndices.Count)
+				{
+					targetListView.EnsureVisible(targetListView.SelectedIndices[0]);
+				}
 				targetListView.EndUpdate();
 			}
 		}
@@ -2228,9 +2231,9 @@ namespace MailMgr
 			// 表示を薄くし、メニューを外す
 			richDisplayText.ForeColor = SystemColors.GrayText;
 			listViewPartMessage.ForeColor = SystemColors.GrayText;
-			richDisplayText.ContextMenu = null;
-			listViewMessage.ContextMenu = null;
-			listViewPartMessage.ContextMenu = null;
+			richDisplayText.ContextMenuStrip = null;
+			listViewMessage.ContextMenuStrip = null;
+			listViewPartMessage.ContextMenuStrip = null;
 
 			richDisplayText.Clear();
 			listViewPartMessage.Items.Clear();
@@ -2309,9 +2312,9 @@ namespace MailMgr
 						}
 					}
 				}
+				// 本文
+				richDisplayText.Text = mdbDtMd2["md2_text"].ToString();
 			}
-			// 本文
-			richDisplayText.Text = mdbDtMd2["md2_text"].ToString();
 
 			// ヘッダーの表示
 			string from = mdbDtMd1["md1_from"].ToString();
@@ -2998,7 +3001,13 @@ namespace MailMgr
 					dt = File.GetLastWriteTime(cacheFiles[i]);
 					if (dt.AddDays(AppCommon.CacheKeepDays) < DateTime.Now)
 					{
-						File.Delete(cacheFiles[i]);
+						try
+						{
+							File.Delete(cacheFiles[i]);
+						}
+						catch (IOException)
+						{
+						}
 					}
 				}
 			}
@@ -3007,7 +3016,13 @@ namespace MailMgr
 			foreach (string fileName1 in
 				Directory.GetFiles(AppCommon.AppWorkSpacePath))
 			{
-				File.Delete(fileName1);
+				try
+				{
+					File.Delete(fileName1);
+				}
+				catch (IOException)
+				{
+				}
 			}
 
 			System.GC.Collect();
@@ -3624,7 +3639,7 @@ namespace MailMgr
 		//インターフェイス メソッド
 		private void menuMailBreak_Click(object sender, System.EventArgs e)
 		{
-			this._breakRequested = true;
+			if (this._isSending || this._isReceiving) { this._breakRequested = true; }
 		}
 
 		/// <summary>
@@ -4778,6 +4793,11 @@ namespace MailMgr
 					tn.BackColor = SystemColors.Highlight;
 					tn.ForeColor = SystemColors.HighlightText;
 				}
+			}
+			else if (this._currentDragOverNode != null)
+			{
+				this._currentDragOverNode.BackColor = SystemColors.Window;
+				this._currentDragOverNode.ForeColor = SystemColors.WindowText;
 			}
 			this._currentDragOverNode = tn;
 		}
