@@ -2296,7 +2296,9 @@ namespace MailMgr
 						lv.Items[lv.Items.Count - 1].Focused = true;
 					}
 				}
-				lv.EnsureVisible(lv.SelectedIndices[0]);
+				if (0 < lv.SelectedIndices.Count){
+					lv.EnsureVisible(lv.SelectedIndices[0]);
+				}
 				lv.EndUpdate();
 			}
 
@@ -2464,8 +2466,8 @@ namespace MailMgr
 						}
 					}
 				}
+				richDisplayText.Text = dr2["md2_text"].ToString();
 			}
-			richDisplayText.Text = dr2["md2_text"].ToString();
 
 			string from = dr["md1_from"].ToString();
 			string to = dr["md1_to"].ToString();
@@ -3240,12 +3242,20 @@ namespace MailMgr
 			for (int i = 0; i < fileNameArray.Length; i++){
 				DateTime dt = File.GetLastWriteTime(fileNameArray[i]);
 				if (dt.AddDays(AppCommon.CacheKeepDays) < DateTime.Now){
-					File.Delete(fileNameArray[i]);
+					try{
+						File.Delete(fileNameArray[i]);
+					}
+					catch(IOException){
+					}
 				}
 			}
 			fileNameArray = Directory.GetFiles(AppCommon.AppWorkSpacePath);
 			foreach(string fileName in fileNameArray){
-				File.Delete(fileName);
+				try{
+					File.Delete(fileName);
+				}
+				catch(IOException){
+				}
 			}
 			System.GC.Collect();
 			System.GC.WaitForPendingFinalizers();
@@ -3724,7 +3734,9 @@ namespace MailMgr
 		private void menuMailBreak_Click(object sender, System.EventArgs e)
 		{
 
-			_breakRequested = true;
+			if (_isSending || _isReceiving){
+				_breakRequested = true;
+			}
 
 		}
 
@@ -3984,15 +3996,20 @@ namespace MailMgr
 				Stream stream = webResponse.GetResponseStream();
 				FileStream fileStream =
 					new FileStream(localUpdateFilePath, FileMode.Create, FileAccess.Write);
-				while (true){
-					int i = stream.ReadByte();
-					if (i == -1){
-						break;
+				try{
+					while (true){
+						int i = stream.ReadByte();
+						if (i == -1){
+							break;
+						}
+						fileStream.WriteByte(Convert.ToByte(i));
 					}
-					fileStream.WriteByte(Convert.ToByte(i));
 				}
-				fileStream.Close();
-				stream.Close();
+				finally{
+					fileStream.Close();
+					stream.Close();
+					webResponse.Close();
+				}
 
 				AwIni ini = new AwIni(localUpdateFilePath);
 				string dataDate = ini.GetValue("Data", "Date", "");
@@ -4154,6 +4171,10 @@ namespace MailMgr
 					tn.BackColor = SystemColors.Highlight;
 					tn.ForeColor = SystemColors.HighlightText;
 				}
+			}
+			else if (_currentDragOverNode != null){
+				_currentDragOverNode.BackColor = SystemColors.Window;
+				_currentDragOverNode.ForeColor = SystemColors.WindowText;
 			}
 			_currentDragOverNode = tn;
 
