@@ -259,7 +259,14 @@ namespace Telsano.Data
                 return false;
             }
 
-            setupColsSchema();
+            try
+            {
+                setupColsSchema();
+            }
+            catch
+            {
+                return false;
+            }
 
             setupUpdateCommand();
             setupInsertCommand();
@@ -1283,7 +1290,7 @@ namespace Telsano.Data
             catch
             {
                 _connection.Close();
-                return;
+                throw;
             }
 
             // All columns name of Temp. DataTable returned
