@@ -150,7 +150,14 @@ namespace Telsano.Data
                 return false;
             }
 
-            setupColsSchema();
+            try
+            {
+                setupColsSchema();
+            }
+            catch
+            {
+                return false;
+            }
             setupUpdateCommand();
             setupInsertCommand();
             setupDeleteCommand();
@@ -863,7 +870,7 @@ namespace Telsano.Data
             catch
             {
                 _connection.Close();
-                return;
+                throw;
             }
 
             string[] strColsName 
