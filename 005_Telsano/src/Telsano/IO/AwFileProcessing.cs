@@ -27,6 +27,7 @@ namespace Telsano.IO
 			}
 			catch
 			{
+				text = null;
 			}
 
 			str = null;
@@ -60,7 +61,16 @@ namespace Telsano.IO
 				// ファイル内容をすべて読み込む
 				int fsize = (int)fio.Length;
 				fdata = new byte[fsize];
-				fio.Read(fdata, 0, fsize);
+				int offset = 0;
+				while (offset < fsize)
+				{
+					int count = fio.Read(fdata, offset, fsize - offset);
+					if (count == 0)
+					{
+						throw new EndOfStreamException();
+					}
+					offset += count;
+				}
 
 				// ファイルを閉じる
 				fio.Close();
@@ -305,7 +315,7 @@ namespace Telsano.IO
 			string baseName = Path.GetFileNameWithoutExtension(srcPath);
 			string ext = Path.GetExtension(srcPath);
 
-			string tempPath = dirPath + "\\" + baseName;
+			string tempPath = Path.Combine(dirPath, baseName);
 
 			string dstPath = tempPath;
 			if (File.Exists(tempPath + ext))
