@@ -144,20 +144,28 @@ namespace Telsano.Mail
 			}
 
 			int pos = _srcMessage.IndexOf("\r\n\r\n");
+			int skip = 4;
+			//--- Starts with a blank line: no header, the body follows it.
+			if(_srcMessage.StartsWith("\r\n", System.StringComparison.Ordinal))
+			{
+				pos = 0;
+				skip = 2;
+			}
 			
 			//---  Header and body are separated by a blank line.
-			if(0 < pos)
+			if(0 <= pos)
 			{
 				//--- header.
 				_headerText = _srcMessage.Substring(0 , pos);//between 0 and pos.
 				//--- body.
-				_bodyText = _srcMessage.Substring(pos + 4);//from pos+4.
+				_bodyText = _srcMessage.Substring(pos + skip);//after the separator.
 				_header = new AwHeaderRead(_headerText , _charsetEnc);
 				_body = new AwBodyRead(_bodyText , _header.Content_Type , _header.Content_Transfer_Encoding , _header.Content_Disposition , _charsetEnc);
 			}
 			//--- Header only.
 			else
 			{
+				_headerText = _srcMessage;
 				_header = new AwHeaderRead(_srcMessage , _charsetEnc);
 				_body = new AwBodyRead("","","","",_charsetEnc);
 			}
