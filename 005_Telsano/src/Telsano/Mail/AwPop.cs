@@ -572,7 +572,7 @@ namespace Telsano.Mail
                         last5Chars = last5Chars + Encoding.ASCII.GetString(readBytes, 0, byteCount);
                     }
                 }
-                while (!(last5Chars.EndsWith("\r\n.\r\n")));
+                while (!(last5Chars.EndsWith("\r\n.\r\n")) && !(memStrm.GetBuffer()[0] == (byte)'-' && last5Chars.EndsWith(CRLF)));
                 try
                 {
                     targetMessageText = enc.GetString(memStrm.ToArray());
@@ -635,7 +635,7 @@ namespace Telsano.Mail
                         last5Chars = last5Chars + Encoding.ASCII.GetString(readBytes, 0, byteCount);
                     }
                 }
-                while (!(last5Chars.EndsWith("\r\n.\r\n")));
+                while (!(last5Chars.EndsWith("\r\n.\r\n")) && !(memStrm.GetBuffer()[0] == (byte)'-' && last5Chars.EndsWith(CRLF)));
                 readBytes = null;
                 GC.Collect();
                 GC.WaitForPendingFinalizers();
