@@ -274,9 +274,13 @@ namespace Telsano.ComponentExtension
                     {
                         hdi.fmt = (hdi.fmt & (~Win32.HDF_SORTDOWN)) | Win32.HDF_SORTUP;
                     }
-                    else
+                    else if(_sorter.SortOrder == SortOrder.Descending)
                     {
                         hdi.fmt = (hdi.fmt & (~Win32.HDF_SORTUP)) | Win32.HDF_SORTDOWN;
+                    }
+                    else
+                    {
+                        hdi.fmt = (hdi.fmt & (~Win32.HDF_SORTUP)) & (~Win32.HDF_SORTDOWN);
                     }
                 }
                 else
