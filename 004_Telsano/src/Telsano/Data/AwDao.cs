@@ -513,6 +513,11 @@ namespace Telsano.Data
             }
             finally
             {
+                sw.Close();
+                if (!retVal)
+                {
+                    System.IO.File.Delete(outputDirectlyPath + "\\schema.ini");
+                }
                 sw = null;
 
                 recordSet = null;
