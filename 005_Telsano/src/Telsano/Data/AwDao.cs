@@ -501,6 +501,11 @@ namespace Telsano.Data
             }
             finally
             {
+                sw.Close();
+                if(!boolResult)
+                {
+                    System.IO.File.Delete(outputDirectlyPath + "\\schema.ini");
+                }
                 sw=null;
                 rs=null;
                 dbTarget=null;
