@@ -109,12 +109,11 @@ Public Class FormMailEdit
 
     Private Sub setupMenu()
 
-        Const FOCUS_TRUE As Boolean = True
         Dim flagAttachmentOperationEnabled As Boolean = False
 
         ' The attachment commands are enabled only while the list has focus and a selection. The
         ' Leave handler disables them again.
-        If Me.listViewPartMessage.Focused = FOCUS_TRUE AndAlso 0 < Me.listViewPartMessage.SelectedItems.Count Then
+        If Me.listViewPartMessage.Focused AndAlso 0 < Me.listViewPartMessage.SelectedItems.Count Then
             flagAttachmentOperationEnabled = True
         Else
             flagAttachmentOperationEnabled = False
@@ -678,13 +677,11 @@ Public Class FormMailEdit
 #Region " Eventhandler "
     Private Sub FormMailEdit_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 
-        Const FLG_VALID = True
-
         Dim formSetting As AwFormSetting = New AwFormSetting()
         formSetting.RestoreLocation(Me)
         formSetting.RestoreSize(Me)
 
-        If AppCommon.GetSrcMessageExists(Me._messageDataId, True) = FLG_VALID Then
+        If AppCommon.GetSrcMessageExists(Me._messageDataId, True) Then
             Me.setupMessage()
         End If
 
@@ -927,14 +924,12 @@ Public Class FormMailEdit
     Private Sub menuMailDeleteAttachment_Click(ByVal sender As Object, ByVal e As EventArgs) Handles menuMailDeleteAttachment.Click
         ' A selected item is removed without the menu's Enabled check, so the Delete key works
         ' while the list has focus.
-        Const FLG_VALID As Boolean = True
-
         Dim i As Integer
         i = 0
         ' The index advances only when nothing was removed, because a removal shifts the next item
         ' into position i.
         Do While i < Me.listViewPartMessage.Items.Count
-            If Me.listViewPartMessage.Items(i).Selected = FLG_VALID Then
+            If Me.listViewPartMessage.Items(i).Selected Then
                 Me.listViewPartMessage.Items(i).Remove()
                 Me._attachmentChanged = True
             Else
@@ -1036,11 +1031,9 @@ Public Class FormMailEdit
     End Sub
 
     Private Sub listViewPartMessage_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) Handles listViewPartMessage.DragEnter
-        Const FLG_VALID = True
-
         ' Only file drops are accepted. The drop handler then skips folders, because File.Exists
         ' is False for them.
-        If e.Data.GetDataPresent(DataFormats.FileDrop, False) = FLG_VALID Then
+        If e.Data.GetDataPresent(DataFormats.FileDrop, False) Then
             'ドロップされたデータがリスト変換できる時
             '.Effectプロパティを変更する
             e.Effect = DragDropEffects.Copy
@@ -1052,7 +1045,6 @@ Public Class FormMailEdit
     End Sub
 
     Private Sub listViewPartMessage_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles listViewPartMessage.DragDrop
-        Const FLG_VALID As Boolean = True
         Dim s As String
         Dim filePaths() As String
         Dim d As Object = e.Data.GetData(DataFormats.FileDrop, False)
@@ -1067,7 +1059,7 @@ Public Class FormMailEdit
 
             Cursor.Current = Cursors.WaitCursor
             For Each s In filePaths
-                If IO.File.Exists(s) = FLG_VALID Then
+                If IO.File.Exists(s) Then
                     Me.addAttachment(s, AppCommon.AttachmentEncodingType)
                     Me._attachmentChanged = True
                 End If

@@ -304,8 +304,6 @@ Namespace MailMgr
 		End Sub
 
 		Private Sub treeView1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles treeView1.DragDrop
-			Const [TRUE] As Boolean = True
-
 			Dim tv As TreeView = CType(sender, TreeView)
 
 			Dim nodeDestination As System.Windows.Forms.TreeNode = tv.GetNodeAt(tv.PointToClient(New Point(e.X, e.Y)))
@@ -314,7 +312,7 @@ Namespace MailMgr
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
 			' A TreeNode payload is a folder drag. A ListViewItem payload is a message drag.
-			If e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) = [TRUE] Then
+			If e.Data.GetDataPresent(GetType(System.Windows.Forms.TreeNode)) Then
 				Dim node As System.Windows.Forms.TreeNode = CType(e.Data.GetData(GetType(System.Windows.Forms.TreeNode)), System.Windows.Forms.TreeNode), nodeNew As System.Windows.Forms.TreeNode
 
 				If Not node Is nodeDestination Then
@@ -354,7 +352,7 @@ Namespace MailMgr
 						tv.SelectedNode = nodeNew
 					End If
 				End If
-			ElseIf e.Data.GetDataPresent(GetType(System.Windows.Forms.ListViewItem)) = [TRUE] Then
+			ElseIf e.Data.GetDataPresent(GetType(System.Windows.Forms.ListViewItem)) Then
 				Dim db As AwDbData = New AwDbData(AppCommon.DataFileName)
 
 				Dim itemSelected As System.Windows.Forms.ListViewItem = CType(e.Data.GetData(GetType(System.Windows.Forms.ListViewItem)), System.Windows.Forms.ListViewItem)
@@ -495,8 +493,6 @@ Namespace MailMgr
 		End Sub
 
 		Private Sub listViewMessage_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles listViewMessage.KeyDown
-			Const [TRUE] As Boolean = True
-
 			Dim i As Integer
 
 			Select Case e.KeyCode
@@ -504,9 +500,9 @@ Namespace MailMgr
 					menuMailDelete_Click(Nothing, Nothing)
 				Case System.Windows.Forms.Keys.A
 					' Ctrl+A selects every message in the list.
-					If e.Control = [TRUE] Then
+					If e.Control Then
 						For i = 0 To listViewMessage.Items.Count - 1
-							listViewMessage.Items(i).Selected = [TRUE]
+							listViewMessage.Items(i).Selected = True
 						Next
 					End If
 			End Select
@@ -566,12 +562,10 @@ Namespace MailMgr
 		End Sub
 
 		Private Sub richDisplayText_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs) Handles richDisplayText.LinkClicked
-			Const [TRUE] As Boolean = True
-
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
 			' Case-sensitive test. Substring(7) drops the 7 characters of "mailto:".
-			If e.LinkText.StartsWith("mailto:") = [TRUE] Then
+			If e.LinkText.StartsWith("mailto:") Then
 				Dim wnd As FormMailEdit = New FormMailEdit()
 
 				wnd.[To] = e.LinkText.Substring(7)
