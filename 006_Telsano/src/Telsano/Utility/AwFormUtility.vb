@@ -68,8 +68,6 @@ Namespace Telsano.Utility
                                                         , ByVal targetName As String _
                                                         , ByVal targetTag As Object) As Integer
 
-            Const EQUALS As Boolean = True
-
             Dim frm As Form
 
             Dim count As Integer = 0
@@ -80,7 +78,7 @@ Namespace Telsano.Utility
                 ' boxed 5, but two separate instances of a class without an Equals override do
                 ' not.
                 If frm.Name = targetName _
-                        AndAlso Object.Equals(frm.Tag, targetTag) = EQUALS Then
+                        AndAlso Object.Equals(frm.Tag, targetTag) Then
 
                     count = count + 1
                 End If
@@ -143,8 +141,6 @@ Namespace Telsano.Utility
         Public Shared Function GetTargetOwnedForms(ByVal owner As Form _
                                                    , ByVal targetName As String _
                                                    , ByVal targetTag As Object) As Form()
-            Const EQUALS As Boolean = True
-
             Dim frm As Form
             Dim forms As Form() = Nothing
 
@@ -163,7 +159,7 @@ Namespace Telsano.Utility
             For Each frm In owner.OwnedForms
 
                 If frm.Name = targetName _
-                        AndAlso Object.Equals(frm.Tag, targetTag) = EQUALS Then
+                        AndAlso Object.Equals(frm.Tag, targetTag) Then
 
                     forms(idx) = frm
                     idx = idx + 1
@@ -245,8 +241,6 @@ Namespace Telsano.Utility
                                                          , ByVal targetName As String _
                                                          , ByVal targetTag As Object) As Integer
 
-            Const EQUALS As Boolean = True
-
             Dim frm As Form
 
             Dim count As Integer = 0
@@ -255,7 +249,7 @@ Namespace Telsano.Utility
                 ' The same Object.Equals rule applies, so a Nothing targetTag matches children
                 ' without a Tag.
                 If frm.Name = targetName _
-                        AndAlso Object.Equals(frm.Tag, targetTag) = EQUALS Then
+                        AndAlso Object.Equals(frm.Tag, targetTag) Then
 
                     count = count + 1
                 End If
@@ -317,8 +311,6 @@ Namespace Telsano.Utility
                                                     , ByVal targetName As String _
                                                     , ByVal targetTag As Object) As Form()
 
-            Const EQUALS As Boolean = True
-
             Dim frm As Form
             Dim forms As Form() = Nothing
 
@@ -333,7 +325,7 @@ Namespace Telsano.Utility
             For Each frm In mdiContainer.MdiChildren
 
                 If frm.Name = targetName _
-                        AndAlso Object.Equals(frm.Tag, targetTag) = EQUALS Then
+                        AndAlso Object.Equals(frm.Tag, targetTag) Then
 
                     forms(idx) = frm
                     idx = idx + 1

@@ -25,8 +25,6 @@ Namespace Telsano.Utility
 
         Private Sub splash_Thread()
 
-            Const REQUESTED_TO_END As Boolean = True
-
             Const MINIMUM_FOLLOW As Long = TimeSpan.TicksPerSecond
             Dim shownAt As Long
 
@@ -42,7 +40,7 @@ Namespace Telsano.Utility
 
                 ' Ending needs both EndSplash and more than one second since showing, so an early
                 ' EndSplash still waits out the second.
-                If _requestedToEnd = REQUESTED_TO_END _
+                If _requestedToEnd _
                         AndAlso MINIMUM_FOLLOW < (System.DateTime.Now.Ticks - shownAt) Then
 
                     Exit Do
