@@ -211,18 +211,16 @@ static int copy_out(char *dst, int size, const char *src, size_t n)
 {
     if (!dst || size <= 0)
         return 0;
-    if (n > (size_t)size - 1) {
+    int cut = n > (size_t)size - 1;
+    if (cut) {
         n = (size_t)size - 1;
         /* back off to the start of a UTF-8 character */
         while (n > 0 && ((unsigned char)src[n] & 0xC0) == 0x80)
             n--;
-        memcpy(dst, src, n);
-        dst[n] = '\0';
-        return size - 1; /* cut short: Windows answers nSize-1 */
     }
     memcpy(dst, src, n);
     dst[n] = '\0';
-    return (int)n;
+    return cut ? size - 1 : (int)n; /* cut short: Windows answers nSize-1 */
 }
 
 int GetPrivateProfileString(const char *lpAppName, const char *lpKeyName, const char *lpDefault,
