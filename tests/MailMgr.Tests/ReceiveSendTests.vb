@@ -314,6 +314,32 @@ Namespace MailMgr.Tests
         End Sub
 
         <Fact>
+        Public Sub ARefusedCramMd5EndsTheConnect()
+            Dim port As Integer = FakeServer("220 fake" & vbCrLf, _
+                Function(line) If(line.StartsWith("EHLO"), "250 AUTH CRAM-MD5", If(line.StartsWith("AUTH"), "504 not now", "221 bye")) & vbCrLf, New List(Of String))
+            Using app As New AppSession(AppSession.Account("SmtpAuth", "True", "SmtpAuthCramMd5", "True"))
+                Dim smtp As Telsano.Mail.AwSmtp = app.Field(Of Telsano.Mail.AwSmtp)("_smtp")
+                smtp.Port = port
+                Assert.False(smtp.Connect())
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub ARefusedDataSendsNoMessage()
+            Dim heard As New List(Of String)
+            Dim port As Integer = FakeServer("220 fake" & vbCrLf, _
+                Function(line) If(line.StartsWith("RCPT"), "550 no such user", If(line = "DATA", "554 no valid recipients", "250 ok")) & vbCrLf, heard)
+            Using app As New AppSession()
+                Dim smtp As Telsano.Mail.AwSmtp = app.Field(Of Telsano.Mail.AwSmtp)("_smtp")
+                smtp.Port = port
+                Assert.True(smtp.Connect())
+                Assert.False(smtp.SendMessage(Message("Refused", "For no one.").Replace(vbLf, vbCrLf)))
+            End Using
+            Dim lines() As String = heard.ToArray()
+            Assert.All(lines.Skip(Array.IndexOf(lines, "DATA") + 1), Sub(line) Assert.Equal("QUIT", line))
+        End Sub
+
+        <Fact>
         Public Sub AServerHangingUpMidLineEndsTheReceive()
             Dim port As Integer = FakeServer("+OK", Nothing, Nothing)
             Using app As New AppSession()

@@ -200,7 +200,8 @@ Namespace Mail
                         sendCommandText("AUTH CRAM-MD5" + ControlChars.CrLf)
                         response = receiveResponseText()
                         If Not response.StartsWith("334") Then
-                            success = False
+                            sendCommandText("QUIT" + ControlChars.CrLf)
+                            Return False
                         End If
 
                         Dim sAuthCmdLine As String = getCramMd5Response(response.Substring(4)) '334
@@ -413,7 +414,7 @@ Namespace Mail
                 sendCommandText("DATA" + ControlChars.CrLf)
                 reply = receiveResponseText()
                 If Not reply.StartsWith("354") Then
-                    success = False
+                    Return False
                 End If
 
                 '4-1.Send message   "\r\n.\r\n" -> 250

@@ -219,7 +219,8 @@ Namespace Telsano.Mail
                     retCode = Me.receiveResponseText()
 
                     If retCode.StartsWith("334") = False Then
-                        result = False
+                        Me.sendCommandText("QUIT" & CRLF)
+                        Return False
                     End If
 
                     Dim authResponse As String = Me.getCramMd5Response(retCode.Substring(4))
@@ -419,7 +420,7 @@ Namespace Telsano.Mail
                 Me.sendCommandText("DATA" & CRLF)
                 retCode = Me.receiveResponseText()
                 If retCode.StartsWith("354") = False Then
-                    result = False
+                    Return False
                 End If
 
                 ' sending message

@@ -215,7 +215,8 @@ namespace Telsano.Mail
                     responseText = receiveResponseText();
                     if (!responseText.StartsWith("334"))
                     {
-                        ret = false;
+                        sendCommandText("QUIT" + CRLF);
+                        return false;
                     }
                     string responseCramMD5 = getCramMd5Response(responseText.Substring(4, responseText.Length - 4));
                     sendCommandText(responseCramMD5 + CRLF);
@@ -417,7 +418,7 @@ namespace Telsano.Mail
                 responseText = receiveResponseText();
                 if (!responseText.StartsWith("354"))
                 {
-                    ret = false;
+                    return false;
                 }
                 sendMessageText(tmpText + "\r\n.\r\n", enc);
                 responseText = receiveResponseText();

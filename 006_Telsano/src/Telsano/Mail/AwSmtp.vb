@@ -217,7 +217,8 @@ Namespace Telsano.Mail
 
                     response = receiveResponseText()
                     If response.StartsWith("334") = False Then
-                        result = False
+                        sendCommandText("QUIT" + CRLF)
+                        Return False
                     End If
 
 
@@ -466,7 +467,7 @@ Namespace Telsano.Mail
 
                 response = receiveResponseText()
                 If response.StartsWith("354") = False Then
-                    result = False
+                    Return False
                 End If
 
 
