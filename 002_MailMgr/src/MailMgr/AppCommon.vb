@@ -145,7 +145,7 @@ Public Class AppCommon
         End If
 
         ' The header is read as ASCII; charset and boundary values are ASCII.
-        Dim sr As New StreamReader(srcPath, System.Text.Encoding.ASCII)
+        Using sr As New StreamReader(srcPath, System.Text.Encoding.ASCII)
 
         While sr.Peek >= 0
 
@@ -204,6 +204,7 @@ Public Class AppCommon
                 End If
             End While
         End If
+        End Using
 
         Return srcEncoding
     End Function

@@ -254,7 +254,7 @@ Public Class AppCommon
             Return Nothing
         End If
         ' ASCII is enough here because only header lines and charset names are parsed.
-        Dim sr As StreamReader = New StreamReader(path, System.Text.Encoding.ASCII)
+        Using sr As StreamReader = New StreamReader(path, System.Text.Encoding.ASCII)
 
         'Read Root Header String
         Do Until (0 > sr.Peek)
@@ -320,6 +320,7 @@ Public Class AppCommon
         Loop
 
         Return enc
+        End Using
     End Function
 
     ''' <summary>
