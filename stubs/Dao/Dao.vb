@@ -44,6 +44,7 @@ Namespace DAO
 
     Public Enum RecordsetOptionEnum
         dbConsistent = 32
+        dbFailOnError = 128
     End Enum
 
     Public Enum LockTypeEnum
@@ -152,7 +153,8 @@ Namespace DAO
             Throw New NotSupportedException("Replica synchronization is not available in this engine.")
         End Sub
 
-        Public Sub Execute(ByVal query As String)
+        ''' <summary>A failing statement always raises and changes nothing (options is dbFailOnError).</summary>
+        Public Sub Execute(ByVal query As String, ByVal options As RecordsetOptionEnum)
             Using conn As SqliteConnection = DBEngineClass.Connect(_fileName)
                 Using cmd As New SqliteCommand(query, conn)
                     cmd.ExecuteNonQuery()

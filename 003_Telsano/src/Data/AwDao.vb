@@ -319,7 +319,7 @@ Public Class AwDao
             ' The table name is inserted unquoted. A name containing spaces or a reserved word
             ' must arrive already bracketed.
             insertSql = "INSERT INTO " & targetTableName & " SELECT * FROM " & importTable
-            db.Execute(insertSql, Nothing)
+            db.Execute(insertSql, RecordsetOptionEnum.dbFailOnError)
 
             ' Close errors are swallowed, so the result stays True once the INSERT has succeeded.
             ' A failing close skips the closes after it.

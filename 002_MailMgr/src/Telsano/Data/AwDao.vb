@@ -368,7 +368,7 @@ Namespace Telsano.Data
                 ' passed already bracketed.
                 sql = "INSERT INTO " & targetTableName & " SELECT * FROM " & fromClause
                 ' SELECT * takes every CSV column, so the CSV columns must fit the target table.
-                dbDb.Execute(sql)
+                dbDb.Execute(sql, DAO.RecordsetOptionEnum.dbFailOnError)
 
                 ' Close the Csv-related objects. If this fails, that's not a
                 ' big deal, because they'll be closed when we try to close

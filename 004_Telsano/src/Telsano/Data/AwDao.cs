@@ -374,7 +374,7 @@ namespace Telsano.Data
 
                 string from   = "[Text;database=" + System.IO.Path.GetDirectoryName(csvFileName) + "].[" + quoteName(System.IO.Path.GetFileName(csvFileName)) + "]";
                 string insert = "INSERT INTO [" + quoteName(targetTableName) + "] SELECT * FROM " + from;
-                db.Execute(insert,null);
+                db.Execute(insert,DAO.RecordsetOptionEnum.dbFailOnError);
 
                 try
                 {

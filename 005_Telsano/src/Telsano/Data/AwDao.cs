@@ -372,7 +372,7 @@ namespace Telsano.Data
                 string selectStr="[Text;database=" + System.IO.Path.GetDirectoryName(csvFileName) + "]." + System.IO.Path.GetFileName(csvFileName);
                 string sqlStr="INSERT INTO " + targetTableName + " SELECT * FROM " + selectStr;
 
-                dbSource.Execute(sqlStr,null);
+                dbSource.Execute(sqlStr,DAO.RecordsetOptionEnum.dbFailOnError);
 
 				try
 				{

@@ -304,7 +304,7 @@ Namespace Telsano.Data
 				Dim fromPath As String = "[Text;database=" & Path.GetDirectoryName(csvFileName) & "]." & Path.GetFileName(csvFileName)
 				sqlStr = "INSERT INTO " & targetTableName & " SELECT * FROM " & fromPath
 
-				dbFromDb.Execute(sqlStr)
+				dbFromDb.Execute(sqlStr, DAO.RecordsetOptionEnum.dbFailOnError)
 
 				' Close errors are ignored, so a completed insert still returns True.
 				Try
