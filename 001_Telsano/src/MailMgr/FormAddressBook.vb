@@ -252,7 +252,7 @@ Namespace MailMgr
          Return addressesText
       End Function
 
-      Private Sub FormAddressBook_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, MyBase.Click
+      Private Sub FormAddressBook_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
          ' Registers this window globally. FormClosing sets the reference back to Nothing.
          AppCommon.AddressBookForm = Me
