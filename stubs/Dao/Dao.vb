@@ -153,7 +153,7 @@ Namespace DAO
             Throw New NotSupportedException("Replica synchronization is not available in this engine.")
         End Sub
 
-        ''' <summary>A failing statement always raises and changes nothing (options is dbFailOnError).</summary>
+        ''' <summary>Every statement runs as with dbFailOnError: a failing one raises and changes nothing.</summary>
         Public Sub Execute(ByVal query As String, ByVal options As RecordsetOptionEnum)
             Using conn As SqliteConnection = DBEngineClass.Connect(_fileName)
                 Using cmd As New SqliteCommand(query, conn)
