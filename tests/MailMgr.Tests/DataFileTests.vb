@@ -60,6 +60,21 @@ Namespace MailMgr.Tests
         End Sub
 
         <Fact>
+        Public Sub DeleteWithUpdateSendsOnlyItsRowAndFindsAKeyNamedWithASpace()
+            Dim fileName As String = newDataFile()
+            Dim dbd As New AwDbData(fileName)
+            Assert.True(dbd.Execute("CREATE TABLE keytbl ([key no] TEXT PRIMARY KEY, name TEXT)", True))
+            Assert.True(dbd.Execute("INSERT INTO keytbl VALUES ('a', 'first')", True))
+            Assert.True(dbd.Execute("INSERT INTO keytbl VALUES ('b', 'second')", True))
+            Dim data As New AwDbExData(fileName, "keytbl")
+            Assert.True(data.Fill("SELECT * FROM keytbl"))
+            Assert.Equal(AwDeleteRowResult.Succeeded, data.DeleteRow(New Object() {"a"}, False))
+            Assert.Equal(AwDeleteRowResult.Succeeded, data.DeleteRow(New Object() {"b"}, True))
+            ' Row a is deleted here only and stays in the file until it is sent.
+            Assert.Equal("a", CStr(dbd.ExecuteScalar("SELECT [key no] FROM keytbl", True)))
+        End Sub
+
+        <Fact>
         Public Sub UidListIsClearedWithJetDelete()
             Dim fileName As String = newDataFile()
             Dim dbd As New AwDbData(fileName)

@@ -357,10 +357,11 @@ Namespace MailMgr.Tests
         <Fact>
         Public Sub AnErrorReplyToRetrEndsTheRead()
             Dim port As Integer = FakeServer("+OK" & vbCrLf, _
-                Function(line) If(line.StartsWith("RETR"), "-ERR no such message", "+OK") & vbCrLf, New List(Of String))
+                Function(line) If(line.StartsWith("RETR 1"), "-ERR no such message" & vbCrLf, "+OK" & vbCrLf & If(line.StartsWith("RETR"), "unfinished", "")), New List(Of String))
             Using app As New AppSession()
                 Dim pop As Telsano.Mail.AwPop = app.Field(Of Telsano.Mail.AwPop)("_pop")
                 pop.Port = port
+                pop.Timeout = 1000
                 Assert.True(pop.Connect())
                 Dim message() As Byte = {}
                 Dim t As New Threading.Thread(Sub() message = pop.ReceiveMessageBytes(1))
@@ -368,6 +369,8 @@ Namespace MailMgr.Tests
                 t.Start()
                 Assert.True(t.Join(5000))
                 Assert.Null(message)
+                ' A message that never ends times out, and the read answers Nothing as well.
+                Assert.Null(pop.ReceiveMessageBytes(2))
             End Using
         End Sub
 

@@ -323,12 +323,12 @@ Namespace Telsano.Data
             For i = 0 To _pkColsName.Length - 1
                 If sqlWhere = "" Then
                     sqlWhere += _
-                        _pkColsName(i) & _
+                        "[" & _pkColsName(i) & "]" & _
                         " = ?"
                 Else
                     sqlWhere += _
                         " AND " & _
-                        _pkColsName(i) & _
+                        "[" & _pkColsName(i) & "]" & _
                         " = ?"
                 End If
                 _tempCommand.Parameters.AddWithValue( _
@@ -446,13 +446,16 @@ Namespace Telsano.Data
                 Case AwSrcRowState.Unchanged
                     oRow.Delete()
                     If update Then
-                        ' UpdateDeleted sends every locally deleted row, not only this one. If it
-                        ' fails, the row stays marked Deleted locally.
-                        If UpdateDeleted() Then
+                        ' Only this row is sent. If it fails, the row stays marked Deleted locally.
+                        Try
+                            _connection.Open()
+                            _dataAdapter.Update(New DataRow() {oRow})
+                            _connection.Close()
                             Return AwDeleteRowResult.Succeeded
-                        Else
+                        Catch
+                            _connection.Close()
                             Return AwDeleteRowResult.Failed
-                        End If
+                        End Try
                     Else
                         Return AwDeleteRowResult.Succeeded
                     End If
@@ -551,12 +554,12 @@ Namespace Telsano.Data
             For i = 0 To _pkColsName.Length - 1
                 If sqlWhere = "" Then
                     sqlWhere += _
-                        _pkColsName(i) & _
+                        "[" & _pkColsName(i) & "]" & _
                         " = ?"
                 Else
                     sqlWhere += _
                         " AND " & _
-                        _pkColsName(i) & _
+                        "[" & _pkColsName(i) & "]" & _
                         " = ?"
                 End If
                 _tempCommand.Parameters.AddWithValue( _

@@ -617,11 +617,11 @@ namespace Telsano.Data
             {
                 if (tempStr2 == "")
                 {
-                    tempStr2 = _pkColsName[i2] + " = ?";
+                    tempStr2 = "[" + _pkColsName[i2] + "] = ?";
                 }
                 else
                 {
-                    tempStr2 = tempStr2 + " AND " + _pkColsName[i2] + " = ?";
+                    tempStr2 = tempStr2 + " AND [" + _pkColsName[i2] + "] = ?";
                 }
                 this._tempCommand.Parameters.AddWithValue("@" + _pkColsName[i2], tempRow[_pkColsName[i2], DataRowVersion.Original]);
             }
@@ -801,7 +801,18 @@ namespace Telsano.Data
                     tempRow.Delete();
                     if (update)
                     {
-                        result = UpdateDeleted();
+                        try
+                        {
+                            _connection.Open();
+                            _dataAdapter.Update(new DataRow[] { tempRow });
+                            _connection.Close();
+                            result = true;
+                        }
+                        catch
+                        {
+                            _connection.Close();
+                            result = false;
+                        }
                         if (result == true)
                         {
                             return AwDeleteRowResult.Succeeded;
@@ -977,11 +988,11 @@ namespace Telsano.Data
             {
                 if (tempStr2 == "")
                 {
-                    tempStr2 = _pkColsName[i2] + " = ?";
+                    tempStr2 = "[" + _pkColsName[i2] + "] = ?";
                 }
                 else
                 {
-                    tempStr2 = tempStr2 + " AND " + _pkColsName[i2] + " = ?";
+                    tempStr2 = tempStr2 + " AND [" + _pkColsName[i2] + "] = ?";
                 }
                 this._tempCommand.Parameters.AddWithValue("@" + _pkColsName[i2], tempRow[_pkColsName[i2]]);
             }

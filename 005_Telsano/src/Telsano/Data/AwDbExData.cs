@@ -365,7 +365,7 @@ namespace Telsano.Data
             for (int i = 0; i < _pkColsName.Length; i++)
             {
                 if (whereSql != "") whereSql += " AND ";
-                whereSql = whereSql + _pkColsName[i] + " = ?";
+                whereSql = whereSql + "[" + _pkColsName[i] + "] = ?";
                 _tempCommand.Parameters.AddWithValue("@pk" + i, curRow[_pkColsName[i], DataRowVersion.Original]);
             }
 
@@ -486,7 +486,7 @@ namespace Telsano.Data
                     curRow.Delete();
                     if (update)
                     {
-                        if (UpdateDeleted())
+                        if (updateRow(curRow))
                             return AwDeleteRowResult.Succeeded;
                         else
                             return AwDeleteRowResult.Failed;
@@ -580,7 +580,7 @@ namespace Telsano.Data
             for (int i = 0; i < _pkColsName.Length; i++)
             {
                 if (whereSql != "") whereSql += " AND ";
-                whereSql = whereSql + _pkColsName[i] + " = ?";
+                whereSql = whereSql + "[" + _pkColsName[i] + "] = ?";
                 _tempCommand.Parameters.AddWithValue("@pk" + i, curRow[_pkColsName[i]]);
             }
 

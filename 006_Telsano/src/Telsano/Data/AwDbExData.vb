@@ -745,9 +745,9 @@ Public Class AwDbExData
         For i = 0 To _pkColsName.Length - 1
 
             If setValuesParmString = "" Then
-                setValuesParmString = _pkColsName(i) & " = ?"
+                setValuesParmString = "[" & _pkColsName(i) & "] = ?"
             Else
-                setValuesParmString &= " AND " & _pkColsName(i) & " = ?"
+                setValuesParmString &= " AND [" & _pkColsName(i) & "] = ?"
             End If
 
         Next
@@ -913,11 +913,15 @@ Public Class AwDbExData
                 dRow.Delete()
 
                 If update Then
-                    If UpdateDeleted() Then
+                    Try
+                        _connection.Open()
+                        _dataAdapter.Update(New DataRow() {dRow})
+                        _connection.Close()
                         Return AwDeleteRowResult.Succeeded
-                    Else
+                    Catch
+                        _connection.Close()
                         Return AwDeleteRowResult.Failed
-                    End If
+                    End Try
                 Else
                     Return AwDeleteRowResult.Succeeded
                 End If
@@ -1063,9 +1067,9 @@ Public Class AwDbExData
 
         For i = 0 To _pkColsName.Length - 1
             If whereParmString = "" Then
-                whereParmString = _pkColsName(i) & " = ?"
+                whereParmString = "[" & _pkColsName(i) & "] = ?"
             Else
-                whereParmString &= " AND " & _pkColsName(i) & " = ?"
+                whereParmString &= " AND [" & _pkColsName(i) & "] = ?"
             End If
         Next
 

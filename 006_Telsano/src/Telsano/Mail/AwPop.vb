@@ -426,6 +426,7 @@ Public Class AwPop
 
 		sendCommandText("RETR " + targetNum.ToString() + CRLF)
 		bytes = receiveMessageBytesToEnd()
+		If (bytes Is Nothing) Then Return Nothing
 
 		Dim strText As String = ""
 		For i As Integer = 0 To bytes.Length - 1
